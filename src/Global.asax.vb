@@ -1,0 +1,67 @@
+Imports System.Web
+Imports System.Web.SessionState
+
+Public Class [Global]
+    Inherits System.Web.HttpApplication
+
+#Region " Component Designer Generated Code "
+
+
+    'NOTE: The following procedure is required by the Component Designer
+    'It can be modified using the Component Designer.  Do not modify it
+    'using the code editor.
+    Private components As System.ComponentModel.IContainer
+
+    Public Sub New()
+        MyBase.New()
+
+        InitializeComponent()
+
+    End Sub
+
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container
+    End Sub
+
+#End Region
+
+    Sub Application_Start(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the application is started
+        Try
+            Dim appSettings As New Application.ApplicationSettings
+            appSettings.ConfigFileName = "GarbeTor.config"
+            appSettings.Load()
+            appSettings = Nothing
+        Catch ex As Exception
+            HttpContext.Current.Response.Write("Error While Initializing Application:")
+            HttpContext.Current.Response.Write(ex.Message)
+            HttpContext.Current.Trace.Warn(ex.Message)
+        End Try
+
+    End Sub
+
+    Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the session is started
+    End Sub
+
+    Sub Application_BeginRequest(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires at the beginning of each request
+    End Sub
+
+    Sub Application_AuthenticateRequest(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires upon attempting to authenticate the use
+    End Sub
+
+    Sub Application_Error(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when an error occurs
+    End Sub
+
+    Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the session ends
+    End Sub
+
+    Sub Application_End(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the application ends
+    End Sub
+
+End Class

@@ -1,0 +1,30 @@
+''' <summary>
+''' Menu page for the message templates. Its only logic is the access check.
+''' </summary>
+Public Class configuration_messages
+    Inherits System.Web.UI.Page
+
+#Region " Web Form Designer Generated Code "
+
+    'This call is required by the Web Form Designer.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+    End Sub
+
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        'CODEGEN: This method call is required by the Web Form Designer
+        'Do not modify it using the code editor.
+        InitializeComponent()
+    End Sub
+
+#End Region
+
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Both checks must pass. This is the same pair the template editors require.
+        GarbeTor.CallaRel.SecurityChecker.CheckThisPage(GarbeTor.BVGlobals.FunctionId.Configuration)
+        GarbeTor.CallaRel.SecurityChecker.CheckThisPage(GarbeTor.BVGlobals.FunctionId.SuperIUserOnlyFunctionality)
+
+    End Sub
+
+
+End Class
