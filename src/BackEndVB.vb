@@ -6,7 +6,7 @@ Imports GarbeTor.StoreObjects
 ''' <summary>
 ''' Order search page whose filter persists in Session across visits.
 ''' </summary>
-Public Class orders
+Public Class orders1
     Inherits System.Web.UI.Page
 
 #Region " Web Form Designer Generated Code "

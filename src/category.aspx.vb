@@ -6,7 +6,7 @@ Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 
-Public Class category : Inherits System.Web.UI.Page
+Public Class category1 : Inherits System.Web.UI.Page
 
     Protected WithEvents dlProducts As DataList
 
