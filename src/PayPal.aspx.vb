@@ -47,7 +47,7 @@ Public Class PayPal
 
 			' validate against paypal
 			strPayPalData += "&cmd=_notify-validate"
-			Dim objPayPalRequest As HttpWebRequest = WebRequest.Create("https://www.paypal.com/cgi-bin/webscr")
+			Dim objPayPalRequest As HttpWebRequest = WebRequest.Create(If(CStr(Application("PayPalNotifyURL")) > "", CStr(Application("PayPalNotifyURL")), "https://www.paypal.com/cgi-bin/webscr"))
 			objPayPalRequest.AllowAutoRedirect = False ' This is needed to prevent getting a response code of 302
 			objPayPalRequest.Method = "POST"
 			objPayPalRequest.ContentType = "application/x-www-form-urlencoded"

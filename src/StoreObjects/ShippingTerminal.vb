@@ -799,9 +799,7 @@ Namespace StoreObjects
             iWeightLBS = 0
             iWeightLBS = Convert.ToInt32(dWeightLBS)
             iWeightOZS = 0
-            ' The ounce figure is taken from the full weight, not from the fraction left after
-            ' Math.Floor.
-            iWeightOZS = BV2Utilities.ConvertPoundsToOunces(dTotalWeight)
+            iWeightOZS = BV2Utilities.ConvertPoundsToOunces(dTotalWeight - dWeightLBS)
 
             'Shipping_USPS_Server
             sURL = ""
@@ -1004,7 +1002,7 @@ Namespace StoreObjects
             iWeightLBS = 0
             iWeightLBS = Convert.ToInt32(dWeightLBS)
             iWeightOZS = 0
-            iWeightOZS = BV2Utilities.ConvertPoundsToOunces(dTotalWeight)
+            iWeightOZS = BV2Utilities.ConvertPoundsToOunces(dTotalWeight - dWeightLBS)
 
             'Shipping_USPS_Server
             sURL = ""
