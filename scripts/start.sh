@@ -9,6 +9,8 @@ RUN=$ROOT/run
 SRC=$ROOT/src
 URL=http://127.0.0.1:8080/
 mkdir -p "$RUN/mail/new" "$RUN/mail/cur" "$RUN/mail/tmp" "$RUN/nginx-tmp"
+# Folders the site writes uploads into (product images, swatches, download files).
+mkdir -p "$SRC/images/products" "$SRC/Images/Swatches" "$SRC/files"
 
 alive() { [ -f "$RUN/$1.pid" ] && kill -0 "$(cat "$RUN/$1.pid")" 2>/dev/null; }
 free() { ! (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null || { echo "Port $1 is taken by another program." >&2; exit 1; }; }

@@ -322,7 +322,7 @@ Public Class productinfo1
 
                 'No support for other image types in popup
                 If strExt = "jpg" Or strExt = "gif" Or strExt = "png" Then
-                    Dim objImageInfo As System.Drawing.Image = System.Drawing.Image.FromFile(strAppPath)
+                    Dim objImageInfo As System.Drawing.Image = System.Drawing.Image.FromFile(strAppPath.Replace("\", "/"))
                     If Not objImageInfo Is Nothing Then
                         iWidth = objImageInfo.Width
                         iHeight = objImageInfo.Height

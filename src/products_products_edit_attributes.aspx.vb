@@ -468,7 +468,7 @@ Public Class products_products_edit_attributes
             If blnInventory = "1" And (Me.lstNewType.SelectedItem.Value = "2" Or Me.lstNewType.SelectedItem.Value = "4") Then
                 Me.lblError.Text = "Inventory Tracking is Not Available for Text Boxes or Description Areas.  Pick SELECT or SWATCH type for inventory tracking."
             Else
-                Dim thisProduct As New GarbeTor.StoreObjects.Product(Me.inEditID.Text)
+                Dim thisProduct As New GarbeTor.StoreObjects.Product : thisProduct.Load(Me.inEditID.Text)
 
                 If blnInventory = "1" Then
                     'See if there are already 2 inventory-enabled attributes for this product ...

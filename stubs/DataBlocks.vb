@@ -214,6 +214,7 @@ Namespace BVSoftware.DataBlocks
                 table.Rows.Add(row)
             End While
             table.EndLoadData()
+            table.AcceptChanges() ' rows come back Unchanged, as DataAdapter.Fill leaves them
             Return table
         End Function
     End Class
