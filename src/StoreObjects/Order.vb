@@ -1066,7 +1066,7 @@ Namespace StoreObjects
             sSubject = sSubject.Replace("<<loginpage>>", HttpContext.Current.Application("SiteStandardRoot") & "login.aspx")
             sSubject = sSubject.Replace("<<homepage>>", HttpContext.Current.Application("SiteStandardRoot"))
             sSubject = sSubject.Replace("<<timestamp>>", Now)
-            sSubject = sSubject.Replace("<<adminlink>>", HttpContext.Current.Application("SiteCheckoutRoot") & "/admin/orders_details.aspx?id=" & OrderID)
+            sSubject = sSubject.Replace("<<adminlink>>", HttpContext.Current.Application("CheckoutRoot") & "admin/orders_details.aspx?id=" & OrderID)
             sSubject = sSubject.Replace("<<ordernumber>>", OrderID)
             sSubject = sSubject.Replace("<<timeoforder>>", TimeOfOrder)
             sSubject = sSubject.Replace("<<status>>", StatusName)
