@@ -1,0 +1,23 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="GarbeTor._default" %>
+<%@ Register TagPrefix="uc" TagName="Header" Src="~/Header.ascx" %>
+<%@ Register TagPrefix="uc" TagName="Footer" Src="~/Footer.ascx" %>
+<html>
+<head><title>Home</title></head>
+<body>
+<form id="Form1" method="post" runat="server">
+<uc:Header id="Header1" runat="server" />
+<h1><asp:Label ID="lblName" runat="server" /></h1>
+<asp:Label ID="lblDescription" runat="server" />
+<asp:Label ID="lblError" runat="server" />
+<asp:DataList ID="dlProducts" runat="server">
+  <ItemTemplate>
+    <asp:HyperLink ID="lnkImage" runat="server"><asp:Image ID="productimage" runat="server" /><asp:Literal ID="ProductAnim" runat="server" /></asp:HyperLink><br>
+    <asp:HyperLink ID="lnkName" runat="server" /><br>
+    <asp:HyperLink ID="lnkPrice" runat="server" /><br>
+    <asp:HyperLink ID="lnkButton" runat="server" Text="Details" />
+  </ItemTemplate>
+</asp:DataList>
+<uc:Footer id="Footer1" runat="server" />
+</form>
+</body>
+</html>
