@@ -117,4 +117,7 @@ case $code in
                    exit 1 ;;
 esac
 echo "Site answers (HTTP $code)."
+if [ -f scripts/services.sh ]; then   # the stand-in builds itself on its first start
+  for _ in $(seq 180); do curl -s -o /dev/null -m 5 "http://127.0.0.1:8081/control/state?gateway=paypal" && break; sleep 1; done
+fi
 login
