@@ -43,7 +43,7 @@ Public Class Reports
                     drTemp("name") = thisProduct.Name
                 Else
                     drTemp("sku") = ""
-                    drTemp("name") = "Product ID " & thisProduct.ID
+                    drTemp("name") = "Product ID " & drTemp.Item("productID")
                 End If
 
             Next
