@@ -131,7 +131,7 @@ Public Class WebForm
             Next
         Next
         For Each m As Match In Regex.Matches(Html, "<textarea\b([^>]*)>(.*?)</textarea>", opts)
-            list.Add(New KeyValuePair(Of String, String)(Attr(m.Value, "name"), WebUtility.HtmlDecode(m.Groups(2).Value)))
+            list.Add(New KeyValuePair(Of String, String)(Attr(m.Value, "name"), Regex.Replace(WebUtility.HtmlDecode(m.Groups(2).Value), "^\r?\n", "")))    ' a browser drops the newline after <textarea>
         Next
         Dim names = list.Select(Function(f) f.Key).Concat(AllNames()).ToList()
         For i As Integer = 0 To pairs.Length - 2 Step 2
