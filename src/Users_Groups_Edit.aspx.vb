@@ -192,6 +192,11 @@ Public Class Users_Groups_Edit
     Sub SaveGroup()
         SuccessLabel.Text = ""
         SavePermissions()
+        ' The saved permissions become the ones held, so a second save on this page sends only new changes.
+        For Each permID As Integer In New Integer() {1, 1000, 2000, 3000, 4000, 5000, 6000}
+            ViewState.Remove("chk" & permID)
+        Next
+        LoadPermissions()
         SaveGeneralInfo()
         SuccessLabel.Text = "Your changes have been saved"
     End Sub
