@@ -1119,11 +1119,11 @@ Public Class ShoppingCart
     Public Function GetShippingDiscounts(ByVal SubTotal As Double, ByVal AddPrice As Double, ByVal ItemCount As Integer) As Double
         Dim dTotalDiscounts As Double = 0.0
         Dim retTable As DataTable
-        retTable = _data.ShoppingCart_GetOrderDiscounts(Now.ToString(), Now.ToString())
+        retTable = _data.ShoppingCart_GetShippingDiscounts(Now.ToString(), Now.ToString())
         If Not retTable Is Nothing Then
             Dim counter As Integer = 0
             Dim applyDiscount As Boolean
-            ' Every active discount row is considered here, without the qualifyQty or qualifyTotal
+            ' Every active shipping discount row is considered here, without the qualifyQty or qualifyTotal
             ' tests that GetOrderDiscounts applies. A percentage row is taken of AddPrice, the
             ' shipping amount passed in.
             For counter = 0 To retTable.Rows.Count - 1
