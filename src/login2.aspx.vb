@@ -64,6 +64,7 @@ Public Class login2
                     If Not ua Is Nothing Then
                         Session("AutoLoginAttempted") = 1
                         inUsername.Text = ua.UserName
+                        Session("AuthenticatedUserID") = ua.ID
                         Cache.Insert("AuthenticatedUser" & ua.ID, ua, Nothing, Cache.NoAbsoluteExpiration, New TimeSpan(0, 5, 0))
                         RedirectOnComplete()
                     End If

@@ -205,7 +205,7 @@ Namespace BusinessLayer
       Return True
     End Function
 
-    Private Sub SendNewAccountMail(ByVal toUser As GarbeTor.CallaRel.UserAccount, ByVal tempPassword As String)
+    Public Sub SendNewAccountMail(ByVal toUser As GarbeTor.CallaRel.UserAccount, ByVal tempPassword As String)
       If toUser Is Nothing Then Exit Sub
 
       Dim theMail As System.Web.Mail.MailMessage
