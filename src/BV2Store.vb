@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Web
-Imports GarbeTor.CallaRel
-
 ''' <summary>
 ''' The store's per-request helpers: the signed-in user, the visitor's cart and address book, the
 ''' event log, and the URLs of the logo, custom-page and product images kept under images\.

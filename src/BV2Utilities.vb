@@ -1,5 +1,3 @@
-Imports System.Web
-
 ''' <summary>
 ''' Small helpers shared by the store: embed markup for .swf/.svg images, random passwords and
 ''' unit conversions, plus the admin page permissions.

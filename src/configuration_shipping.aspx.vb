@@ -1,8 +1,3 @@
-Imports System.Data
-Imports System.Web.UI.WebControls
-Imports GarbeTor.StoreObjects
-Imports GarbeTor.CallaRel
-
 ''' <summary>
 ''' Lists the ship methods with their type and price; each links to configuration_shipping_edit.aspx,
 ''' can be deleted, and a new one can be added.

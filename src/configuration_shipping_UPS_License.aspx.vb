@@ -1,6 +1,3 @@
-Imports System.Web
-Imports GarbeTor.CallaRel.SecurityChecker
-
 ''' <summary>
 ''' Shows the UPS licence terms, stores the access licence number the merchant was given as
 ''' Shipping_UPS_License, then goes on to Configuration_Shipping_UPS_Register.aspx with the

@@ -1,8 +1,3 @@
-Imports System.Data
-Imports System.Web.UI.WebControls
-Imports GarbeTor.StoreObjects
-Imports GarbeTor.CallaRel
-
 ''' <summary>
 ''' Edits one ship method (?id=): its name, type and price, the regions and countries it is not
 ''' offered in, and, for the rate-table type, a link to its levels.

@@ -1,6 +1,3 @@
-Imports GarbeTor.CallaRel
-Imports GarbeTor.BusinessLayer
-
 ''' <summary>
 ''' Storefront forgotten-password page (forgotpassword.aspx): gives the account of the e-mail entered a
 ''' new password and mails it with the forgot-password mail settings.

@@ -1,13 +1,3 @@
-#Region " Imports "
-Imports System
-Imports System.Web.UI.WebControls
-Imports System.Web
-Imports GarbeTor.StoreObjects
-Imports GarbeTor.CallaRel
-Imports GarbeTor.BusinessLayer
-Imports MetaBuilders.WebControls
-#End Region
-
 ''' <summary>
 ''' Adds one address to the signed-in user's address book, then returns to the address book.
 ''' </summary>

@@ -1,5 +1,3 @@
-Imports GarbeTor.CallaRel
-
 ''' <summary>
 ''' Card-viewing password (orders_ccauth.aspx?OrderNumber=, linked from both order pages): a password equal to
 ''' Application("CCPassword") is kept in Session("CCPassword"), which the order pages compare to show the full

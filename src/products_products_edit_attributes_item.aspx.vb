@@ -1,7 +1,3 @@
-Imports System.Web
-Imports System.Web.UI
-Imports System.Web.UI.WebControls
-
 ''' <summary>
 ''' Edits one attribute item: name, price and weight adjustment, default selection and, for swatch
 ''' lists, the swatch image Images/Swatches/&lt;ItemID&gt;.jpg that the store pages show.

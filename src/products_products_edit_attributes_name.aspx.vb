@@ -1,7 +1,3 @@
-Imports System.Web
-Imports System.Web.UI
-Imports System.Web.UI.WebControls
-
 ''' <summary>
 ''' Edits one attribute: name, inventory flag and the settings the product page reads from its
 ''' ProductAttributeInfo (TextBoxRows, TextBoxColumns, TextBoxWrap for text boxes, Description for

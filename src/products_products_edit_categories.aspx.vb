@@ -1,7 +1,3 @@
-Imports System.Web
-Imports System.Web.UI
-Imports System.Web.UI.WebControls
-
 Public Class products_products_edit_categories
 	Inherits System.Web.UI.Page
 

@@ -1,7 +1,3 @@
-Imports System.Web
-Imports System.Web.UI
-Imports System.Web.UI.WebControls
-
 ''' <summary>
 ''' Downloadable files of a product. Each upload is kept as files\&lt;productID&gt;_&lt;filename&gt;.config,
 ''' the name BVFiles.DeleteFileDownload and the download page use.

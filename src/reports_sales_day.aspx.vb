@@ -1,5 +1,3 @@
-Imports GarbeTor.CallaRel
-
 ''' <summary>
 ''' The orders of one day (reports_sales_day.aspx?Date=, from the day rows of reports_sales), each linking to
 ''' its details.

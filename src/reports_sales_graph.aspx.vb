@@ -1,7 +1,3 @@
-Imports System.Drawing
-Imports System.Drawing.Imaging
-Imports GarbeTor.CallaRel
-
 ''' <summary>
 ''' The chart of reports_sales (reports_sales_graph.aspx?DateCode=MMYYYY): one bar per day of the month, its
 ''' height the day's order total, sent as a PNG image.

@@ -2,11 +2,6 @@
 ' Runs on MariaDB through MySqlConnector. The given SQL Server SQL stays as the callers wrote it; what MariaDB
 ' does not take is rewritten here: TOP n -> LIMIT n, statements run together without ";" are split and run in
 ' order on one connection, DELETE t WHERE -> DELETE FROM t WHERE, date strings in the current culture -> ISO.
-Imports System.Collections.Generic
-Imports System.Data
-Imports System.Globalization
-Imports System.Text.RegularExpressions
-Imports MySqlConnector
 
 Namespace BVSoftware.DataBlocks
 

@@ -1,7 +1,5 @@
 ' Stands in for the outside library BVSoftware.Encryption (DESEncryptor for card numbers and checkout tokens,
 ' MD5Encryptor for passwords). DES is real (System.Security.Cryptography); the output is upper-case hex text.
-Imports System.Security.Cryptography
-Imports System.Text
 
 Namespace BVSoftware.Encryption
 

@@ -2,7 +2,6 @@
 ' generated SOAP proxy of the Rich Payments web service (GarbeTor.com.richsolutions.www). No card is charged.
 ' Both answer declined unless a test has set its gateway to approve at the service stand-in
 ' (GET http://127.0.0.1:8081/control/state?gateway=NAME answers "1"); any error counts as declined.
-Imports System.Net
 
 Namespace BVSoftware.ConcordEFSNetInterface
 

@@ -1,8 +1,5 @@
 ' Stands in for the outside library MetaBuilders.WebControls (server controls registered in web.config with the
 ' tag prefix "mbwc"): DefaultButtons, FirstFocus, ConfirmedImageButton, RollOverLink, RemoteWindow.
-Imports System.Collections.Generic
-Imports System.Web.UI
-Imports System.Web.UI.WebControls
 
 Namespace MetaBuilders.WebControls
 

@@ -1,9 +1,3 @@
-Imports System.IO
-Imports System.Net
-Imports System.Text
-Imports System.Web
-Imports System.Xml
-
 Namespace StoreObjects
 
     ''' <summary>
