@@ -40,7 +40,7 @@ Public Class PayPal
 			Dim strPaymentStatus As String = Request.Params("payment_status")
 			Dim strTransactionID As String = Request.Params("txn_id")
 			Dim strOrderID As String = Request.Params("invoice")
-			Dim strGrossTotal As String = Request.Params("settle_amount")
+			Dim strGrossTotal As String = Request.Params("mc_gross")
 			' The form is already URL-encoded here, so appending the notify-validate command
 			' gives the body PayPal expects back.
 			Dim strPayPalData As String = Request.Form.ToString
@@ -73,8 +73,8 @@ Public Class PayPal
 				ElseIf strTransactionResult = "VERIFIED" Then
 
 					' The receiver must be this store's configured PayPal account and the
-					' status must equal "Complete" exactly.
-					If strPayPalReceiveEmail = Application("PayPalUsername") And strPaymentStatus = "Complete" Then
+					' status must equal "Completed" exactly.
+					If strPayPalReceiveEmail = Application("PayPalUsername") And strPaymentStatus = "Completed" Then
 
 						Dim objord As New Order
 
@@ -83,7 +83,7 @@ Public Class PayPal
 							' check the returned GrossTotal matches order GrandTotal 
 							Try
 
-								' Overpayment is accepted; for example, 25.00 settled against
+								' Overpayment is accepted; for example, 25.00 paid against
 								' a 24.99 total marks the order paid. A non-numeric amount
 								' throws and is only traced.
 								If Convert.ToDouble(strGrossTotal) >= objord.GrandTotal Then

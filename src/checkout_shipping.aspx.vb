@@ -240,7 +240,7 @@ Partial Class checkout_shipping
                         dr.Item("cost") = methodPrice
                         dr.Item("name") = DT.Rows(i).Item(1)
                         dr.Item("id") = DT.Rows(i).Item(0)
-                        If Convert.ToInt32(dr.Item("id")) >= 7 And Convert.ToInt32(dr.Item("id")) <= 18 Then
+                        If Convert.ToInt32(DT.Rows(i).Item(2)) >= 7 And Convert.ToInt32(DT.Rows(i).Item(2)) <= 18 Then
                             UPSIntegrationActive = True
                         End If
                         dtAll.Rows.Add(dr)

@@ -216,8 +216,9 @@ Public Class CatalogueTests
             w.Click("btnAddDiscount")
             Assert.Contains("discounts_edit.aspx", w.Url.AbsolutePath)
             w.Click("btnAddProducts", "inNOTProducts", id)
+            ' The discount ends today: it still applies all day.
             w.Click("btnSave", "inName", discount, "lstType", "2", "inAmount", "5", "lstApplyTo", "1",
-                    "inStartDate", Date.Today.AddDays(-1).ToString("M/d/yyyy"), "inEndDate", Date.Today.AddDays(1).ToString("M/d/yyyy"))
+                    "inStartDate", Date.Today.AddDays(-1).ToString("M/d/yyyy"), "inEndDate", Date.Today.ToString("M/d/yyyy"))
             Assert.EndsWith("/admin/discounts.aspx", w.Url.AbsolutePath)
             Assert.Contains(discount, w.Html)
             Dim shop As New WebForm()

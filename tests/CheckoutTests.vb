@@ -43,6 +43,7 @@ Public Class CheckoutTests
 
     Private Shared Function PayByCard(shop As WebForm, email As String) As String
         shop.Click("btnContinue", Card(email, "4111111111111111", "12", CStr(Date.Today.Year + 1)))
+        If email IsNot Nothing Then Assert.Contains("lblEmail"">" & email & "<", shop.Html)
         Return PlaceOrder(shop)
     End Function
 
@@ -214,7 +215,7 @@ Public Class CheckoutTests
             w.Click("btnSave", "inWeight", "20")
             Dim tableId = NewShipMethod(w, table, "100", "0")
             NewShipMethod(w, perItem, "2", "1.25")
-            NewShipMethod(w, parcel, "5", "0")
+            NewShipMethod(w, parcel, "5", "0.40")
             NewShipMethod(w, express, "3", "0")
             NewShipMethod(w, ups, "7", "0")
             w.Get("admin/configuration_shipping_edit_table.aspx?id=" & tableId)
@@ -233,7 +234,7 @@ Public Class CheckoutTests
                     AddToCart(shop, id, "1")
                     EnterAddress(shop)
                     Assert.Contains("$9.00 - " & table, shop.Html)
-                    Assert.Matches("\$\d+\.\d\d - " & parcel, shop.Html)
+                    Assert.Contains("$21.00 - " & parcel, shop.Html)
                     Assert.Matches("\$\d+\.\d\d - " & ups, shop.Html)
                     Assert.DoesNotContain(express, shop.Html)
                     AddToCart(shop, id, "1")
@@ -349,8 +350,8 @@ Public Class CheckoutTests
                     Assert.Contains("Click below to pay with PayPal.", shop.Html)
                     Assert.Contains("&amp;invoice=" & order, shop.Html)
                     Dim key = DownloadKey(shop)
-                    Dim notice = New Dictionary(Of String, String) From {{"receiver_email", "paypal@example.com"}, {"payment_status", "Complete"},
-                        {"txn_id", Unique("TX")}, {"invoice", order}, {"settle_amount", "14.00"}}
+                    Dim notice = New Dictionary(Of String, String) From {{"receiver_email", "paypal@example.com"}, {"payment_status", "Completed"},
+                        {"txn_id", Unique("TX")}, {"invoice", order}, {"mc_gross", "14.00"}}
                     Using c As New HttpClient()
                         c.PostAsync(New Uri(WebForm.BaseUrl, "PayPal.aspx"), New FormUrlEncodedContent(notice)).Result.Dispose()
                         shop.Get("downloadfiles.aspx?key=" & key)

@@ -68,9 +68,7 @@ INSERT INTO ShipMethodType (id, name) VALUES
   (18,  'UPS Saver'),                     -- 65
   (100, 'Order Total Range (rate table)');
 
--- Ship methods: no page in this tree creates ship methods (ShipMethod.Save has no caller), so at
--- least one must be seeded for checkout to offer shipping. checkout_shipping.aspx.vb:243 treats
--- ship method *ids* 7..18 as carrier-integrated, which suggests ids equal to types for those.
+-- Ship methods: one is seeded so that checkout offers shipping from the start.
 INSERT INTO ShipMethod (id, name, type, price) VALUES
   (1, 'Standard Shipping', 1, 5.00);
 ALTER TABLE ShipMethod AUTO_INCREMENT = 100;

@@ -16,11 +16,8 @@ Partial Public Class DataProvider
             request.CommandType = CommandType.Text
             request.AddParameter("@id", id)
             request.AddParameter("@name", Name)
-            ' ToShortDateString drops the time of day and formats the date in the current
-            ' culture's short pattern. The database must read that pattern the same way, or day
-            ' and month can swap without an error (03/04 read either way round).
-            request.AddParameter("@StartDate", StartDate.ToShortDateString)
-            request.AddParameter("@EndDate", EndDate.ToShortDateString)
+            request.AddParameter("@StartDate", StartDate)
+            request.AddParameter("@EndDate", EndDate)
             request.AddParameter("@ApplyTo", ApplyTo)
             request.AddParameter("@Type", Type)
             request.AddParameter("@Amount", Amount)
@@ -46,8 +43,8 @@ Partial Public Class DataProvider
         request.Command = "INSERT INTO Discounts (name,startdate,enddate,applyto,type,amount,qualifyqty,qualifytotal,requirescoupon,couponcode) VALUES(@name,@startdate,@enddate,@applyto,@type,@amount,@qualifyqty,@qualifytotal,@requirescoupon,@couponcode) SELECT @@IDENTITY as NewID"
         request.CommandType = CommandType.Text
         request.AddParameter("@name", Name)
-        request.AddParameter("@StartDate", StartDate.ToShortDateString)
-        request.AddParameter("@EndDate", EndDate.ToShortDateString)
+        request.AddParameter("@StartDate", StartDate)
+        request.AddParameter("@EndDate", EndDate)
         request.AddParameter("@ApplyTo", ApplyTo)
         request.AddParameter("@Type", Type)
         request.AddParameter("@Amount", Amount)

@@ -20,7 +20,7 @@ Namespace StoreObjects
     ''' <summary>
     ''' Holds an order's shipping inputs and turns them into a charge for one shipping method. For
     ''' flat rate the method's price is the whole charge, for per item it is the charge per item,
-    ''' and for postal methods it is a surcharge added when positive. Weights are in pounds and
+    ''' and for postal methods the postage is returned (the cart adds the price). Weights are in pounds and
     ''' dimensions in inches. Carrier and postal requests read their server and credentials from
     ''' application state and write to the request trace, so an active HttpContext is required.
     ''' </summary>
@@ -688,13 +688,6 @@ Namespace StoreObjects
                 Throw New ArgumentException("Error Calculating Shipping: " & ex.Message)
             End Try
 
-            ' dPrice is added only when positive, as a surcharge on the quoted postage. For
-            ' example, 7.10 postage plus a 1.50 method price returns 8.60. A zero price, or the -1
-            ' left by a failed Load, adds nothing.
-            If dPrice > 0 Then
-                dCost = dCost + dPrice
-            End If
-
             Return dCost
         End Function
 
@@ -705,10 +698,6 @@ Namespace StoreObjects
             Catch ex As Exception
                 Throw New ArgumentException("Error Calculating Shipping: " & ex.Message)
             End Try
-
-            If dPrice > 0 Then
-                dCost = dCost + dPrice
-            End If
 
             Return dCost
         End Function
@@ -721,10 +710,6 @@ Namespace StoreObjects
                 Throw New ArgumentException("Error Calculating Shipping: " & ex.Message)
             End Try
 
-            If dPrice > 0 Then
-                dCost = dCost + dPrice
-            End If
-
             Return dCost
         End Function
 
@@ -735,10 +720,6 @@ Namespace StoreObjects
             Catch ex As Exception
                 Throw New ArgumentException("Error Calculating Shipping: " & ex.Message)
             End Try
-
-            If dPrice > 0 Then
-                dCost = dCost + dPrice
-            End If
 
             Return dCost
         End Function

@@ -344,6 +344,12 @@ Public Class ShoppingCart
             Else
                 dTaxRate = 0
             End If
+            ' The order's user name as SaveAsOrder gives it: the signed-in user's, else the payment step's e-mail.
+            If BV2Store.IsUserAuthenticated() = bSuccess Then
+                sUserName = BV2Store.GetCurrentUser().UserName
+            ElseIf Not (_legacyData.CreditCardInfo(0).IsEmailNull) Then
+                sUserName = _legacyData.CreditCardInfo(0).Email
+            End If
             ' The coupon lives in Session, so it is picked up only here on Load. The CouponCode
             ' setter writes Session but does not change sCouponCode or recalculate.
             If HttpContext.Current.Session("CouponCode") <> Nothing Then sCouponCode = HttpContext.Current.Session("CouponCode")
