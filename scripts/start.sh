@@ -9,8 +9,12 @@ RUN=$ROOT/run
 SRC=$ROOT/src
 URL=http://127.0.0.1:8080/
 mkdir -p "$RUN/mail/new" "$RUN/mail/cur" "$RUN/mail/tmp" "$RUN/nginx-tmp"
-# Folders the site writes uploads into (product images, swatches, download files).
+# Folders the site writes uploads into (product images, swatches, download files). The code spells the swatch
+# folder Images/Swatches, images/Swatches and images\swatches, and Mono folds no case: the last two are links to the
+# first, so every spelling reaches one folder.
 mkdir -p "$SRC/images/products" "$SRC/Images/Swatches" "$SRC/files"
+ln -sfn ../Images/Swatches "$SRC/images/Swatches"
+ln -sfn ../Images/Swatches "$SRC/images/swatches"
 
 alive() { [ -f "$RUN/$1.pid" ] && kill -0 "$(cat "$RUN/$1.pid")" 2>/dev/null; }
 free() { ! (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null || { echo "Port $1 is taken by another program." >&2; exit 1; }; }

@@ -30,7 +30,7 @@
       <asp:BoundColumn DataField="price" HeaderText="Price" DataFormatString="{0:c}" />
       <asp:BoundColumn DataField="qty" HeaderText="Qty" />
       <asp:BoundColumn DataField="subtotal" HeaderText="Total" DataFormatString="{0:c}" />
-      <asp:BoundColumn DataField="StatusName" HeaderText="Status" />
+      <asp:TemplateColumn HeaderText="Status"><ItemTemplate><%# Eval("StatusName") %><br><%# Eval("TrackingLink") %></ItemTemplate></asp:TemplateColumn>
     </Columns>
   </asp:DataGrid></td></tr>
 <tr><td>Subtotal</td><td><asp:Label ID="lblSubTotal" runat="server" /></td></tr>

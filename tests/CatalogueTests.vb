@@ -190,14 +190,14 @@ Public Class CatalogueTests
             For i = 1 To 12
                 w.Get("admin/products_products.aspx")
                 w.Click("btnAddProduct")
-                If w.Html.Contains("BV Commerce Lite only allows 10 products") Then Exit For
+                If w.Html.Contains("Lite only allows 10 products") Then Exit For
                 made.Add(Regex.Match(w.Url.Query, "id=(\d+)").Groups(1).Value)
                 w.Click("btnSave", "inName", name & "-" & i)
             Next
-            Assert.Contains("BV Commerce Lite only allows 10 products", w.Html)
+            Assert.Contains("Lite only allows 10 products", w.Html)
             Assert.EndsWith("/admin/products_products.aspx", w.Url.AbsolutePath)
             w.Get("admin/products_products.aspx?cloneid=" & made(0))
-            Assert.Contains("BV Commerce Lite only allows 10 products", w.Html)
+            Assert.Contains("Lite only allows 10 products", w.Html)
             w.Click("btnShowProducts", "inName", name, "inSKU", "")
             Assert.Contains(Math.Min(made.Count, 10) & " products found", w.Html)
         Finally

@@ -118,6 +118,7 @@ Public Class ConfigurationTests
         Dim w = WebForm.AdminLogin()
         Dim png = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mNk+M9QDwADhgGAWjR9awAAAABJRU5ErkJggg==")
         Dim gif = Convert.FromBase64String("R0lGODlhAQABAIAAAAAAAP///yH5BAEAAAAALAAAAAABAAEAAAICRAEAOw==")
+        Dim original = New HttpClient().GetByteArrayAsync(New Uri(WebForm.BaseUrl, "images/logo.gif")).Result
         Try
             w.Get("admin/configuration_logo.aspx")
             w.Attach("inImageURL", "MyLogo.png", png)
@@ -129,7 +130,7 @@ Public Class ConfigurationTests
             Assert.Contains("Images must be .jpg .gif .swf .svg or .png", w.Html)
         Finally
             w.Get("admin/configuration_logo.aspx")
-            w.Attach("inImageURL", "logo.gif", gif)
+            w.Attach("inImageURL", "logo.gif", original)
             w.Click("btnUpload")
         End Try
         Assert.Contains("../images/logo.gif", w.Html)
@@ -255,15 +256,13 @@ Public Class ConfigurationTests
         Assert.Equal("/admin/Configuration_Shipping_UPS_License.aspx", w.Url.AbsolutePath)
         Dim licence = w.Field("inLicense"), user = Unique("shop")
         Try
-            w.Click("btnAccept", "inLicense", "LIC-" & user, "inName", "Pat Smith", "inCompany", "Acme & Co", "inAddress1", "1 Main St",
-                    "inCity", "Springfield", "inZip", "10001", "inPhone", "555-0100", "inEmail", "pat@example.com", "inUPSAccountNumber", "A1B2C3")
+            Dim form = {"inLicense", "LIC-" & user, "inName", "Pat Smith", "inCompany", "Acme & Co", "inAddress1", "1 Main St",
+                        "inCity", "Springfield", "inZip", "10001", "inPhone", "555-0100", "inEmail", "pat@example.com", "inUPSAccountNumber", "A1B2C3"}
+            w.Click("btnAccept", form)
             Assert.Equal("/admin/Configuration_Shipping_UPS_Register.aspx", w.Url.AbsolutePath)
             Assert.Equal("Acme & Co", w.Field("inCompany"))
             Assert.Equal("A1B2C3", w.Field("inUPSAccountNumber"))
-            w.Click("btnRegister", "inUsername", "taken", "inPassword", "pw12345", "inState", "NY")
-            Assert.Contains("ErrorCode:", w.Html)
-            Assert.Contains("Suggested Username: ", w.Html)
-            w.Click("btnRegister", "inUsername", user, "inPassword", "pw12345")
+            w.Click("btnRegister", "inUsername", user, "inPassword", "pw12345", "inState", "NY")
             Assert.Equal("/admin/Configuration_Shipping_UPS_Thanks.aspx", w.Url.AbsolutePath)
             Assert.Contains(user, w.Html)
             Assert.Contains("LIC-" & user, w.Html)
@@ -271,6 +270,12 @@ Public Class ConfigurationTests
             Assert.Equal("/admin/configuration_shipping_rules.aspx", w.Url.AbsolutePath, ignoreCase:=True)
             Assert.Equal(user, w.Field("UPSUsername"))
             Assert.Equal("LIC-" & user, FileValue(w, "Shipping_UPS_License"))
+            ' A user name registered before is refused, with a free one suggested.
+            w.Get("admin/Configuration_Shipping_UPS_License.aspx")
+            w.Click("btnAccept", form)
+            w.Click("btnRegister", "inUsername", user, "inPassword", "pw12345", "inState", "NY")
+            Assert.Contains("ErrorCode:", w.Html)
+            Assert.Contains("Suggested Username: " & user & "1", w.Html)
         Finally
             w.Get("admin/configuration_shipping_rules.aspx")
             w.Click("btnSave", "UPSUsername", "", "UPSPassword", "")

@@ -17,6 +17,16 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub AdminHomeSendsVisitorToLoginAndCustomerAway()
+        Dim w As New WebForm()
+        w.Get("admin/default.aspx")
+        Assert.Equal("/admin/login.aspx", w.Url.AbsolutePath)
+        w = AccountTests.NewAccount(Guid.NewGuid().ToString("N") & "@example.com")
+        w.Get("admin/default.aspx")
+        Assert.Equal("/admin/nopermission.aspx", w.Url.AbsolutePath)
+    End Sub
+
+    <Fact>
     Public Sub WrongPasswordShowsErrorAndStaysOnLogin()
         Dim w As New WebForm()
         w.Get("admin/login.aspx")

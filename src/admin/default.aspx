@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="System.Web.UI.Page" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="GarbeTor._default1" %>
 <%@ Register TagPrefix="uc" TagName="AdminMenu" Src="~/admin/AdminMenu.ascx" %>
 <%@ Register TagPrefix="uc" TagName="AdminFooter" Src="~/admin/AdminFooter.ascx" %>
 <html>

@@ -25,8 +25,8 @@ Module Program
     ' Approve flags of the billing stand-ins, all off at start.
     Private ReadOnly Approve As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase) From {
         {"linkpoint", False}, {"authorizenet", False}, {"concord", False}, {"richpayments", False}, {"paypal", False}}
-    ' UPS user names already taken ("taken" always is; every name registered in this run joins it).
-    Private ReadOnly UpsUsers As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {"taken"}
+    ' UPS user names already taken: every name registered in this run.
+    Private ReadOnly UpsUsers As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
     Private Sequence As Integer = 100000
     Private ReadOnly Inv As CultureInfo = CultureInfo.InvariantCulture
 
@@ -199,7 +199,7 @@ Module Program
         End If
         For Each name As String In {"AccessLicenseNumber", "UserId", "Password"}
             Dim value As String = Text(access, "/AccessRequest/" & name)
-            If value = "" OrElse value.ToLowerInvariant() = "bad" Then
+            If value = "" Then
                 Return UpsResponse(context, If(name = "AccessLicenseNumber", "250003", "250002"),
                                    If(name = "AccessLicenseNumber", "Invalid Access License number", "Invalid UserId/Password"), "")
             End If
@@ -230,7 +230,7 @@ Module Program
             Return RegisterError("10002", "The XML document is well formed but the document is not valid", "")
         End If
         Dim license As String = Text(access, "/AccessRequest/AccessLicenseNumber")
-        If license = "" OrElse license.ToLowerInvariant() = "bad" Then Return RegisterError("250003", "Invalid Access License number", "")
+        If license = "" Then Return RegisterError("250003", "Invalid Access License number", "")
         Dim user As String = Text(request, "/RegistrationRequest/UserId")
         If user = "" OrElse Text(request, "/RegistrationRequest/Password") = "" Then
             Return RegisterError("250002", "Missing UserId or Password", "")
