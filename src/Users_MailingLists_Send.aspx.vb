@@ -147,9 +147,9 @@ Public Class Users_MailingLists_Send
             'Try from Application cache first
             mailServer = CType(System.Web.HttpContext.Current.Application("MailServer"), String)
 
-            ' Server names of two characters or fewer fall back to localhost. A missing MailServer
-            ' setting makes Length throw, which the Catch only traces, so no mail is sent.
-            If (mailServer.Length > 2) Then
+            ' A missing MailServer setting, or a server name of two characters or fewer, falls back
+            ' to localhost.
+            If (Not mailServer Is Nothing AndAlso mailServer.Length > 2) Then
                 ' SmtpServer is shared across the process, so it is set again before every
                 ' message.
                 Mail.SmtpMail.SmtpServer = mailServer

@@ -71,7 +71,7 @@ Public Class EmailFriend1
                 Dim tmpMailServer As String
                 tmpMailServer = ""
                 tmpMailServer = CStr(Application("MailServer"))
-                If tmpMailServer.Length > 2 Then
+                If Not tmpMailServer Is Nothing AndAlso tmpMailServer.Length > 2 Then
                     SmtpMail.SmtpServer = tmpMailServer
                 Else
                     SmtpMail.SmtpServer = "localhost"

@@ -250,7 +250,7 @@ Namespace BusinessLayer
       Try
         Dim smtpServer As String = ""
         smtpServer = System.Web.HttpContext.Current.Application.Item("MailServer")
-        If smtpServer.Length > 2 Then
+        If Not smtpServer Is Nothing AndAlso smtpServer.Length > 2 Then
           System.Web.Mail.SmtpMail.SmtpServer = smtpServer
         Else
           ' if nothing is specified, then rely on iis smpt server in the local mail drop folder, not recommended for concurrent sessions, but will work better in dev settings

@@ -1120,7 +1120,7 @@ Namespace StoreObjects
             Try
                 Dim sMailServer As String = ""
                 sMailServer = HttpContext.Current.Application("MailServer")
-                If (sMailServer.Length > 2) Then
+                If (Not sMailServer Is Nothing AndAlso sMailServer.Length > 2) Then
                     SmtpMail.SmtpServer = sMailServer
                 Else
                     SmtpMail.SmtpServer = "localhost"
