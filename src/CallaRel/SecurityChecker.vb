@@ -34,6 +34,8 @@ Namespace CallaRel
               End If
             End If
           End If
+        Else
+          System.Web.HttpContext.Current.Response.Redirect("nopermission.aspx", True)
         End If
       Else
         If Not System.Web.HttpContext.Current.Request.RawUrl Is Nothing Then
