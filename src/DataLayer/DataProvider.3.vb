@@ -536,9 +536,13 @@ Namespace DataLayer
             Dim reader As IDataReader = _Helper.ExecuteReader(req)
             ' One matching row is enough, so a user listed twice on the same list still gives
             ' True.
-            If reader.Read() Then
-                returnValue = True
-            End If
+            Try
+                If reader.Read() Then
+                    returnValue = True
+                End If
+            Finally
+                reader.Close()
+            End Try
             Return returnValue
         End Function
 
@@ -554,9 +558,13 @@ Namespace DataLayer
             Dim reader As IDataReader = _Helper.ExecuteReader(req)
             ' An aggregate COUNT always returns one row, so this read succeeds even for an order
             ' with no items, which gives 0.
-            If reader.Read() Then
-                returnValue = CInt(reader("opencount"))
-            End If
+            Try
+                If reader.Read() Then
+                    returnValue = CInt(reader("opencount"))
+                End If
+            Finally
+                reader.Close()
+            End Try
             Return returnValue
         End Function
 
