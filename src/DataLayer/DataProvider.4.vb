@@ -178,6 +178,7 @@ Partial Public Class DataProvider
         If dRes.Read = True Then
             iNewOrderID = CInt(dRes("NewID"))
         End If
+        dRes.Close()
         Return iNewOrderID
     End Function
 
@@ -419,6 +420,7 @@ Partial Public Class DataProvider
         If dRes.Read = True Then
             iNewOrderItemID = CInt(dRes("NewID"))
         End If
+        dRes.Close()
         Return iNewOrderItemID
     End Function
 
@@ -528,12 +530,12 @@ Partial Public Class DataProvider
         Dim req As BVSoftware.DataBlocks.DataRequest
         Dim myTotal As Double
 
-        sql = "SELECT "
+        sql = "SELECT Sum(subtotal) as total FROM (SELECT "
         If Records.Length > 0 AndAlso Convert.ToInt32(Records) > 0 Then
             sql = sql & " TOP " & Records
         End If
-        sql = sql & " Sum(subtotal) as total " & " FROM orders " & " WHERE  affiliateid=@affiliateID"
-        sql = sql & " AND TimeOfOrder >= @startDate AND TimeofOrder <= @EndDate"
+        sql = sql & " subtotal " & " FROM orders " & " WHERE  affiliateid=@affiliateID"
+        sql = sql & " AND TimeOfOrder >= @startDate AND TimeofOrder <= @EndDate) AS t"
         myTotal = 0
 
         req = New BVSoftware.DataBlocks.DataRequest
@@ -547,6 +549,7 @@ Partial Public Class DataProvider
         If dRes.Read = True AndAlso Not IsDBNull(dRes("total")) Then
             myTotal = CDbl(dRes("total"))
         End If
+        dRes.Close()
         Return myTotal
     End Function
 
@@ -563,6 +566,7 @@ Partial Public Class DataProvider
         If dRes.Read() AndAlso Not IsDBNull(dRes("total")) Then
             total = CDbl(dRes("total"))
         End If
+        dRes.Close()
         Return total
     End Function
 
