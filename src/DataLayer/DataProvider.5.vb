@@ -85,6 +85,7 @@ Partial Public Class DataProvider
             ' case-insensitive.
             newid = CInt(reader("NewID"))
         End If
+        reader.Close()
 
         Return newid
     End Function
@@ -212,6 +213,7 @@ Partial Public Class DataProvider
         If reader.Read() Then
             newid = CInt(reader("NewID"))
         End If
+        reader.Close()
 
         Return newid
     End Function
@@ -347,6 +349,7 @@ Partial Public Class DataProvider
         If reader.Read() Then
             newid = CInt(reader("NewID"))
         End If
+        reader.Close()
 
         Return newid
     End Function
@@ -500,6 +503,7 @@ Partial Public Class DataProvider
         If reader.Read() Then
             newid = CInt(reader("NewID"))
         End If
+        reader.Close()
 
         Return newid
     End Function
