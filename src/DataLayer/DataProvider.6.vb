@@ -298,6 +298,7 @@ Partial Public Class DataProvider
         If rdr.Read() Then
             NewID = CInt(rdr("NewID"))
         End If
+        rdr.Close()
         Return NewID
     End Function
 
@@ -310,9 +311,9 @@ Partial Public Class DataProvider
         request.CommandType = CommandType.Text
         request.AddParameter("@attributeID", AttributeID)
         request.AddParameter("@name", Name)
-        ' The adjustments are passed as text from Double.ToString, which uses the current culture.
-        request.AddParameter("@priceadjustment", PriceAdjustment.ToString())
-        request.AddParameter("@weightadjustment", WeightAdjustment.ToString())
+        ' The adjustments are passed as text from Double.ToString, which uses the invariant culture.
+        request.AddParameter("@priceadjustment", PriceAdjustment.ToString(System.Globalization.CultureInfo.InvariantCulture))
+        request.AddParameter("@weightadjustment", WeightAdjustment.ToString(System.Globalization.CultureInfo.InvariantCulture))
         request.AddParameter("@selected", Selected.ToString())
         request.AddParameter("@sortOrder", sortorder.ToString())
         request.Transactional = False
@@ -322,6 +323,7 @@ Partial Public Class DataProvider
         If rdr.Read() Then
             NewID = CInt(rdr("NewID"))
         End If
+        rdr.Close()
         Return NewID
     End Function
 
@@ -334,8 +336,8 @@ Partial Public Class DataProvider
             request.CommandType = CommandType.Text
             request.AddParameter("@ItemID", ItemID)
             request.AddParameter("@name", Name)
-            request.AddParameter("@PriceAdjustment", PriceAdjustment.ToString())
-            request.AddParameter("@weightadjustment", WeightAdjustment.ToString())
+            request.AddParameter("@PriceAdjustment", PriceAdjustment.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            request.AddParameter("@weightadjustment", WeightAdjustment.ToString(System.Globalization.CultureInfo.InvariantCulture))
             request.AddParameter("@selected", Selected.ToString())
             request.Transactional = False
             If _Helper.ExecuteNonQuery(request) > 0 Then
@@ -364,6 +366,7 @@ Partial Public Class DataProvider
         If rdr.Read() Then
             count = CInt(rdr("inventorycount"))
         End If
+        rdr.Close()
 
         Return count
     End Function
@@ -473,6 +476,7 @@ Partial Public Class DataProvider
         If rdr.Read() Then
             count = CInt(rdr("ItemCount"))
         End If
+        rdr.Close()
         Return count
     End Function
 
@@ -491,6 +495,7 @@ Partial Public Class DataProvider
         If rdr.Read() Then
             count = CInt(rdr("ItemCount"))
         End If
+        rdr.Close()
         Return count
     End Function
 
@@ -511,6 +516,7 @@ Partial Public Class DataProvider
         If rdr.Read() Then
             count = CInt(rdr("ItemCount"))
         End If
+        rdr.Close()
         Return count
     End Function
 
@@ -529,6 +535,7 @@ Partial Public Class DataProvider
         If rdr.Read() Then
             count = CInt(rdr("ItemCount"))
         End If
+        rdr.Close()
         Return count
     End Function
 
@@ -548,6 +555,7 @@ Partial Public Class DataProvider
         If rdr.Read() Then
             count = CInt(rdr("ItemCount"))
         End If
+        rdr.Close()
         Return count
     End Function
 
