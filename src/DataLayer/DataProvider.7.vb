@@ -241,7 +241,11 @@ Partial Public Class DataProvider
         req.AddParameter("@taxrate", CStr(taxrate))
         req.Transactional = False
         Dim result As IDataReader = _Helper.ExecuteReader(req)
-        If result.Read Then retVal = CInt(result.Item("NewID"))
+        Try
+            If result.Read Then retVal = CInt(result.Item("NewID"))
+        Finally
+            result.Close()
+        End Try
         Return retVal
     End Function
 
@@ -566,7 +570,11 @@ Partial Public Class DataProvider
         req.AddParameter("@price", CStr(price))
         req.Transactional = False
         Dim result As IDataReader = _Helper.ExecuteReader(req)
-        If result.Read Then retVal = CInt(result.Item("NewID"))
+        Try
+            If result.Read Then retVal = CInt(result.Item("NewID"))
+        Finally
+            result.Close()
+        End Try
         Return retVal
     End Function
 
@@ -599,10 +607,10 @@ Partial Public Class DataProvider
             req4.Transactional = False
             _Helper.ExecuteNonQuery(req)
             _Helper.ExecuteNonQuery(req2)
-            _Helper.ExecuteNonQuery(req3)
-            ' The result reflects only the price-tier delete. A method that had no tiers yields
-            ' False even though its row was deleted.
-            If _Helper.ExecuteNonQuery(req4) > 0 Then
+            Dim deleted As Boolean = _Helper.ExecuteNonQuery(req3) > 0
+            ' The result reflects only the ship method delete, whether or not it had price tiers.
+            _Helper.ExecuteNonQuery(req4)
+            If deleted Then
                 Return True
             Else
                 Return False
@@ -714,9 +722,13 @@ Partial Public Class DataProvider
         Dim result As IDataReader = _Helper.ExecuteReader(req)
         ' If amount is below every tier's total, or the method has no tiers, the charge is 0.
         charge = 0
-        If result.Read Then
-            charge = result.GetDouble(0)
-        End If
+        Try
+            If result.Read Then
+                charge = result.GetDouble(0)
+            End If
+        Finally
+            result.Close()
+        End Try
 
         Return charge
 
