@@ -33,7 +33,7 @@ Public Partial Class myaccount_changepassword
                 ' reuses the cached object instead of reading the store.
                 If System.Web.HttpContext.Current.Cache("AuthenticatedUser" & System.Web.HttpContext.Current.Session("AuthenticatedUserID")) Is Nothing Then
                     user = users.GetUserAccountByID(System.Web.HttpContext.Current.Session("AuthenticatedUserID"))
-                    System.Web.HttpContext.Current.Cache.Insert("AuthenticatedUser" & user.ID, user, Nothing, System.Web.Caching.Cache.NoAbsoluteExpiration, New TimeSpan(0, 5, 0))
+                    If Not user Is Nothing Then System.Web.HttpContext.Current.Cache.Insert("AuthenticatedUser" & user.ID, user, Nothing, System.Web.Caching.Cache.NoAbsoluteExpiration, New TimeSpan(0, 5, 0))
 
                 Else
                     user = CType(System.Web.HttpContext.Current.Cache("AuthenticatedUser" & System.Web.HttpContext.Current.Session("AuthenticatedUserID")), UserAccount)

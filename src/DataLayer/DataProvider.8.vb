@@ -235,9 +235,13 @@ Partial Public Class DataProvider
         req.AddParameter("@qty", qty)
         req.Transactional = False
         Dim dr As IDataReader = _Helper.ExecuteReader(req)
-        If dr.Read Then
-            newid = CInt(dr("NewID"))
-        End If
+        Try
+            If dr.Read Then
+                newid = CInt(dr("NewID"))
+            End If
+        Finally
+            dr.Close()
+        End Try
         Return newid
     End Function
 
@@ -364,9 +368,13 @@ Partial Public Class DataProvider
         req.AddParameter("@WeightAdjustment", weightadjustment)
         req.Transactional = False
         Dim dr As IDataReader = _Helper.ExecuteReader(req)
-        If dr.Read Then
-            newid = CInt(dr("NewID"))
-        End If
+        Try
+            If dr.Read Then
+                newid = CInt(dr("NewID"))
+            End If
+        Finally
+            dr.Close()
+        End Try
         Return newid
     End Function
 #End Region
@@ -467,6 +475,8 @@ Partial Public Class DataProvider
                     .FirstName = CStr(ds.Tables(0).Rows(0)("FirstName"))
                     .LastName = ds.Tables(0).Rows(0)("LastName")
                 End With
+            Else
+                retItem = Nothing
             End If
         End If
         ds = Nothing
