@@ -189,6 +189,7 @@ Partial Public Class DataProvider
             newID = CType(dataReader("NewID"), Integer)
 
         End If
+        dataReader.Close()
         Return newID
     End Function
 
@@ -296,6 +297,7 @@ Partial Public Class DataProvider
             newID = CType(dataReader("NewID"), Integer)
 
         End If
+        dataReader.Close()
         Return newID
     End Function
 
@@ -439,8 +441,8 @@ Partial Public Class DataProvider
             Dim items As New BVSoftware.DataBlocks.DataRequest
             items.Command = "Insert Into ProductXCategory (productID,categoryID) VALUES(@productID,@categoryID)"
             items.CommandType = CommandType.Text
-            items.AddParameter("@categoryID", categoryID)
             items.AddParameter("@productID", productID)
+            items.AddParameter("@categoryID", categoryID)
 
 
             items.Transactional = False
@@ -539,6 +541,7 @@ Partial Public Class DataProvider
             newID = CType(dataReader("NewID"), Integer)
 
         End If
+        dataReader.Close()
         Return newID
     End Function
 
@@ -668,11 +671,11 @@ Partial Public Class DataProvider
 
             mRequest.CommandType = CommandType.Text
             mRequest.AddParameter("@name", name)
-            mRequest.AddParameter("@id", id)
             mRequest.AddParameter("@menuname", menuname)
             mRequest.AddParameter("@content", content)
             mRequest.AddParameter("@ShowInTopMenu", ShowInTopMenu)
             mRequest.AddParameter("@ShowInBottomMenu", ShowInBottomMenu)
+            mRequest.AddParameter("@id", id)
             mRequest.Transactional = False
 
             If _Helper.ExecuteNonQuery(mRequest) > 0 Then
@@ -706,6 +709,7 @@ Partial Public Class DataProvider
             newID = CType(dataReader("NewID"), Integer)
 
         End If
+        dataReader.Close()
         Return newID
     End Function
 
