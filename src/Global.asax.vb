@@ -36,6 +36,7 @@ Public Class [Global]
             HttpContext.Current.Response.Write("Error While Initializing Application:")
             HttpContext.Current.Response.Write(ex.Message)
             HttpContext.Current.Trace.Warn(ex.Message)
+            Throw
         End Try
 
     End Sub
