@@ -31,8 +31,8 @@ Public Class PayPal
 	Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		Dim returnSuccess As Boolean = True
 
-		' Every error is only written to trace, so the page still ends normally whatever
-		' fails.
+		' Every error is written to trace; an error outside the amount check also answers
+		' with a server error status so the notice is sent again.
 		Try
 
 			' read posted data from paypal 
@@ -57,6 +57,7 @@ Public Class PayPal
 			objPayPalRequestStream.Close()
 
 			Dim objPayPalResponse As HttpWebResponse = objPayPalRequest.GetResponse()
+			Try
 
 			If objPayPalResponse.StatusCode = HttpStatusCode.OK Then
 				' Get the response stream  
@@ -106,10 +107,14 @@ Public Class PayPal
 				objPayPalResponse.Close()
 
 			End If
+			Finally
+				objPayPalResponse.Close()
+			End Try
 
 		Catch ex As Exception
 			Trace.Write(ex.Message)
 			Trace.Write(ex.StackTrace)
+			Response.StatusCode = 500
 		End Try
 
 	End Sub
