@@ -805,6 +805,7 @@ Namespace StoreObjects
             sCCExpMonth = ""
             sCCExpYear = ""
             sCCCardType = ""
+            sCVV = ""
             iAffiliateID = 0
         End Function
 
@@ -822,13 +823,13 @@ Namespace StoreObjects
                         sLink = ""
                         sLink = "javascript:window.open('" & HttpContext.Current.Application("SiteStandardRoot") & "Track.aspx?number="
                         sLink &= HttpContext.Current.Server.UrlEncode(dr("TrackingNumber"))
-                        sLink += "&type=" & dr("trackwith")
+                        sLink += "&type=" & HttpContext.Current.Server.UrlEncode(dr("trackwith"))
                         sLink &= "','TrackingInfo','toolbar=no,location=no,directories=no,"
                         sLink &= "status=no,menubar=no,resizable=yes,copyhistory=yes,"
                         sLink &= "scrollbars=yes,width=750,height=450')"
                         dr("TrackingLink") = "<a OnClick=" + Chr(34)
                         dr("TrackingLink") += sLink & Chr(34)
-                        dr("TrackingLink") += " HREF=" + Chr(34) & HttpContext.Current.Request.RawUrl & Chr(34) & ">" & dr("TrackingNumber") & "<br>Click For Tracking Info" & "</a>"
+                        dr("TrackingLink") += " HREF=" + Chr(34) & HttpContext.Current.Server.HtmlEncode(HttpContext.Current.Request.RawUrl) & Chr(34) & ">" & HttpContext.Current.Server.HtmlEncode(dr("TrackingNumber")) & "<br>Click For Tracking Info" & "</a>"
 
                         sRawLink = ""
                         sRawLink = HttpContext.Current.Application("SiteStandardRoot") & "Track.aspx?number=" & HttpContext.Current.Server.UrlEncode(dr("TrackingNumber")) & "&type=" & dr("trackwith")
@@ -972,6 +973,8 @@ Namespace StoreObjects
 
                     If (sDiscounts.Length > 0) Then
                         sCopy = sCopy.Replace("<<item_discounts>>", sDiscounts)
+                    Else
+                        sCopy = sCopy.Replace("<<item_discounts>>", "")
                     End If
                     sCopy = sCopy.Replace("<<item_price>>", String.Format("{0:c}", dtItems.Rows(r).Item("price")))
                     sCopy = sCopy.Replace("<<item_qty>>", dtItems.Rows(r).Item("qty"))
@@ -1140,8 +1143,9 @@ Namespace StoreObjects
                 If (_data.Order_AssignToUser(sOrderID, toUser.ID, toUser.UserName) = True) Then
 
                     SendEmail("1", toUser.UserName)
+                    Return True
                 End If
-                Return True
+                Return False
             Catch ex As Exception
                 BV2Store.LogEvent("Order Assign", ex.Message)
                 Return False
