@@ -998,6 +998,10 @@ Namespace StoreObjects
                             btVal = False
                             sErrorMessage = "Authorize.Net Processing Error: "
                             sErrorMessage &= lErrMsg
+                        Case Else
+                            btVal = False
+                            sErrorMessage = "Authorize.Net Processing Error: "
+                            sErrorMessage &= lErrMsg
                     End Select
                 End If
                 oPayProc = Nothing
@@ -1362,12 +1366,16 @@ Namespace StoreObjects
             'Setup response object
             webResp = webReq.GetResponse()
 
-            'Create input stream to read response
-            readStream = New System.IO.StreamReader(webResp.GetResponseStream)
+            Try
+                'Create input stream to read response
+                readStream = New System.IO.StreamReader(webResp.GetResponseStream)
 
-            'Dump StreamReader Into String And Return it
-            sReturnResponse &= readStream.ReadToEnd()
-            readStream.Close()
+                'Dump StreamReader Into String And Return it
+                sReturnResponse &= readStream.ReadToEnd()
+                readStream.Close()
+            Finally
+                webResp.Close()
+            End Try
             Return sReturnResponse
         End Function
 
@@ -1402,15 +1410,19 @@ Namespace StoreObjects
                 Throw New ArgumentException("Error Creating Web Request: " & ex.Message)
             End Try
 
+            Dim requestStream As System.IO.Stream = Nothing
             Try
                 'Post The Request
-                Dim requestStream As System.IO.Stream = httpRequest.GetRequestStream()
+                requestStream = httpRequest.GetRequestStream()
                 requestStream.Write(utfBytes, 0, utfBytes.Length)
 
                 requestStream.Close()
             Catch ex As Exception
                 Throw New ArgumentException("Error Posting Data: " & ex.Message & " " & ex.Source & " " & ex.StackTrace)
             Finally
+                If requestStream IsNot Nothing Then
+                    requestStream.Close()
+                End If
             End Try
 
             Dim httpResponse As System.Net.HttpWebResponse
