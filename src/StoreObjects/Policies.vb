@@ -141,7 +141,7 @@ Namespace StoreObjects
 
                 Next
                 ' The last page, or a missing id, never reaches the swap.
-                If FoundSortOrder < CurrentActivitySortOrder Then
+                If FoundSortOrder <> -1 AndAlso FoundSortOrder < CurrentActivitySortOrder Then
                     If _data.Policies_UpdateSortOrder(id, SortOrderToMove) = vReturn Then
                         If _data.Policies_UpdateSortOrder(idToMove, FoundSortOrder) = vReturn Then
                             success = True
