@@ -574,7 +574,7 @@ Namespace StoreObjects
                         s &= " [ +" & String.Format("{0:c}", dr("PriceAdjustment")) & "]"
                     Else
                         If dr("PriceAdjustment") < 0 Then
-                            s &= " [ -" & String.Format("{0:c}", dr("PriceAdjustment")) & "]"
+                            s &= " [ -" & String.Format("{0:c}", Math.Abs(CDbl(dr("PriceAdjustment")))) & "]"
                         End If
                     End If
                     ' DataTable column lookups ignore case, so this writes the "displayname"
