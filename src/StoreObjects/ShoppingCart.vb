@@ -985,6 +985,10 @@ Public Class ShoppingCart
             End If
             pOrder = Nothing
         Catch ex As Exception
+            If iResult > 0 Then
+                Dim oOrders As New Orders
+                oOrders.DeleteOrder(iResult)
+            End If
             iResult = -1
             Throw New ArgumentException(ex.Message)
         End Try
