@@ -339,12 +339,13 @@ Public Class ShoppingCartItem
   ''' <summary>
   ''' Options are added to the unit price before discounts, so percentage discounts include them.
   ''' For example, price 20.00 plus an option of +5.00 with 10% off gives a discount of 2.50 and an
-  ''' adjusted price of 22.50. A Qty of 2 then adds 45.00 to the adjusted subtotal.
+  ''' adjusted price of 22.50. A Qty of 2 then gives an adjusted subtotal of 45.00.
   ''' </summary>
   Public Function Calculate() As Boolean
     Try
       dAdjustedPrice = dPrice
       dAdjustedWeight = dWeight
+      sAttributesDisplay = ""
       ' SubTotal uses the base price only, with no options or discounts. The price is rounded to
       ' cents before multiplying, so 19.99 × 3 gives 59.97.
       dSubTotal = Math.Round(dPrice, 2) * Convert.ToDouble(Qty)
@@ -364,8 +365,9 @@ Public Class ShoppingCartItem
       dAdjustedPrice -= dDiscountsTotal
       ' A fixed discount larger than the price gives zero, never a negative price.
       If dAdjustedPrice < 0 Then dAdjustedPrice = 0
-      dAdjustedSubtotal += (dAdjustedPrice * Convert.ToDouble(Qty))
+      dAdjustedSubtotal = (dAdjustedPrice * Convert.ToDouble(Qty))
       dt = Nothing
+      Return True
 
     Catch ex As Exception
       Throw New ArgumentException("Couldn't Calculate Item: " & ex.Message)
