@@ -28,10 +28,11 @@ Public Class Category
         Dim dt As DataTable = _data.Category_Load(ID)
         If Not dt Is Nothing Then
             If dt.Rows.Count > 0 Then
-                ' Description is not read from the row. After Load it keeps its earlier value
-                ' (empty by default), and that value is what Update and Save send.
+                ' Description is read from the row, so Update and Save send the stored value
+                ' unless it has been changed since Load.
                 Me.sID = dt.Rows(0).Item("id")
                 Me.sName = dt.Rows(0).Item("name")
+                Me.sDescription = dt.Rows(0).Item("description")
                 Me.sParentID = dt.Rows(0).Item("ParentID")
                 ' ItemCount is read-only and comes only from Load. Save and Update never write it.
                 Me.sItemCount = dt.Rows(0).Item("itemcount")
