@@ -104,6 +104,9 @@ Public Class Users
 		' The grid is rebound only when the delete succeeds. On failure it stays as it was and
 		' no message is shown.
 		If BizLayerUsers.DeleteUserAccount(sAccountID) = bOK Then
+			If dgUsers.Items.Count = 1 AndAlso dgUsers.CurrentPageIndex > 0 Then
+				dgUsers.CurrentPageIndex -= 1
+			End If
 			BindUsers()
 		End If
 	End Sub
