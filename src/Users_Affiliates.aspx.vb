@@ -64,6 +64,9 @@ Public Class Users_Affiliates
 		Else
 			lblResponse.Text = "No Affiliates Found"
 		End If
+		If dgCategoriesList.CurrentPageIndex > 0 AndAlso dgCategoriesList.CurrentPageIndex * dgCategoriesList.PageSize >= i Then
+			dgCategoriesList.CurrentPageIndex = Math.Max(0, (i - 1) \ dgCategoriesList.PageSize)
+		End If
 		dgCategoriesList.DataSource = dt
 		dgCategoriesList.DataBind()
 		oAff = Nothing
