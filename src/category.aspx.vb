@@ -58,6 +58,7 @@ Public Class category1 : Inherits System.Web.UI.Page
             Try
                 If (oCategoryParent.Load(CStr(iCategoryID)) <> True) Then Throw New ArgumentException("Couldn't Load Category!")
             Catch oException
+                Response.Redirect("default.aspx", True)
             End Try
 
             If CDbl(oCategoryParent.ParentID) > 0 Then
