@@ -43,9 +43,10 @@ Public Class checkout_confirm
         ' An exception anywhere below adds its message to lblError. Labels not yet reached keep
         ' their markup values.
         Try
-            'Populate table with items in cart
+            'Populate table with items in cart; on a postback the grid comes back from view state,
+            ' so its Edit and Delete buttons still raise their commands.
 
-            LoadItems()
+            If Not Page.IsPostBack Then LoadItems()
 
             lblShipAddress.Text = ShoppingCart.FormattedShippingAddress()
             ' A blank or whitespace-only address counts as missing.
@@ -311,6 +312,9 @@ Public Class checkout_confirm
 
         ' re-load the DataGrid with the Card's Items
         LoadItems()
+
+        ' Reloading the page makes Page_Load recompute the totals without the deleted item.
+        Response.Redirect("Checkout_Confirm.aspx")
     End Sub
 
     Public Sub dgItems_ItemDataBound(ByVal sender As Object, ByVal e As DataGridItemEventArgs) Handles dgItems.ItemDataBound
