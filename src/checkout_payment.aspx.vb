@@ -426,13 +426,13 @@ Public Class checkout_payment
 						_cart.CartLegacyData.CreditCardInfo(0).Email = Email.Text.Trim
 						_cart.Save()
 					Catch ex As Exception
-						lblError.Text = "Couldn't save email address"
+						lblError.Text &= "Couldn't save email address<br>"
+						bIsPhoneValid = False
 					End Try
 				End If
 			End If
 		End If
 		WriteAddressToCart()
-		StoreInAddressBook()
 		bIsValid = True
 		If rbCreditCard.Checked = True Then
 			Page.Validate()
@@ -456,6 +456,7 @@ Public Class checkout_payment
 		If bIsValid = True Then
 			If _cart.HasValidBillingAddress = True Then
 				If bIsPhoneValid = True Then
+					StoreInAddressBook()
 					Response.Redirect(CType(Me.Application("CheckoutRoot") & "checkout_confirm.aspx", String), True)
 				End If
 			Else
@@ -553,9 +554,12 @@ Public Class checkout_payment
 			If rbPayPal.Checked = True Then
 				.PaymentMethodID = "2"
 				.PaymentMethodName = "PayPal"
-			Else
+			ElseIf rbTelephone.Checked = True AndAlso Application("TelephoneOrdersAllowed") = 1 Then
 				.PaymentMethodID = "3"
 				.PaymentMethodName = "Telephone"
+			Else
+				lblError.Text &= "Please select a payment method.<br>"
+				Return False
 			End If
 		End With
 		Try
