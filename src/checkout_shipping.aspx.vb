@@ -404,6 +404,7 @@ Partial Class checkout_shipping
                 .StateID = CLng(lstState.SelectedItem.Value)
             Else
                 .State = state.Text.Trim
+                .StateID = -1
             End If
             .Country = lstCountry.SelectedItem.Text
             .CountryID = CLng(lstCountry.SelectedItem.Value)
