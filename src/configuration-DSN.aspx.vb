@@ -68,15 +68,22 @@ End Function
 
 Public Sub BuildDSNString()
         Dim sDSN As String = ""
-        ' Values go in as typed. For example, server db1, database shop, user web and password x
+        ' Plain values go in as typed; values with separators, quotes or edge spaces are quoted.
+        ' For example, server db1, database shop, user web and password x
         ' give "server=db1;database=shop;uid=web;pwd=x".
-        sDSN = "server=" & inSQLServer.text
-        sDSN = sDSN & ";database=" & inSQLDatabase.text
-        sDSN = sDSN & ";uid=" & inSQLUsername.text
-        sDSN = sDSN & ";pwd=" & inSQLPassword.text
+        sDSN = "server=" & QuoteDSNValue(inSQLServer.text)
+        sDSN = sDSN & ";database=" & QuoteDSNValue(inSQLDatabase.text)
+        sDSN = sDSN & ";uid=" & QuoteDSNValue(inSQLUsername.text)
+        sDSN = sDSN & ";pwd=" & QuoteDSNValue(inSQLPassword.text)
         inDSN.text = sDSN
 
 End Sub
+
+Private Function QuoteDSNValue(ByVal sValue As String) As String
+        If sValue Is Nothing Then Return ""
+        If sValue.IndexOfAny(New Char() {";"c, "="c, "'"c, """"c}) < 0 AndAlso sValue.Trim() = sValue Then Return sValue
+        Return """" & sValue.Replace("""", """""") & """"
+End Function
 
 ''' <summary>
 ''' Each setting is saved on its own. A failure does not stop the others, and lblError keeps the
@@ -130,8 +137,8 @@ dim TEST_PASSED as boolean = true
     Call buildDSNString
     If TestDSN() = TEST_PASSED Then
         call UpdateConfigSettings
-        ' This is set even if UpdateConfigSettings wrote to lblError, so both labels can show.
-        lblResponse.text = "DSN Settings Updated!"
+        ' This is set only if UpdateConfigSettings wrote nothing to lblError.
+        If lblError.Text = "" Then lblResponse.text = "DSN Settings Updated!"
 	Else
         lblError.Text = "DSN Test Failed!"
     End If
