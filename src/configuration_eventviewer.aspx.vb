@@ -57,6 +57,11 @@ Public Class configuration_eventviewer
 
 		EventLog.DeleteEvent(eventid)
 
+		' Step back a page when the last row on a later page was deleted.
+		If dgEvents.Items.Count = 1 AndAlso dgEvents.CurrentPageIndex > 0 Then
+			dgEvents.CurrentPageIndex -= 1
+		End If
+
 		LoadEvents()
 	End Sub
 
