@@ -214,7 +214,9 @@ Public Class configuration_payment_methods
         ' Matches on Value (the bound "id"), so the edit links later added to Text do not affect
         ' the lookup.
         iteme = lstProcessors.Items.FindByValue(Method.ProcessorID)
-        iteme.Selected = True
+        If Not iteme Is Nothing Then
+            iteme.Selected = True
+        End If
         iteme = Nothing
         Method = Nothing
     End Sub
