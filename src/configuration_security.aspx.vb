@@ -106,7 +106,7 @@ Public Class configuration_security
             Else
                 cr = Me.Application.Item("SiteStandardRoot")
             End If
-            If Not cr.Substring(cr.Length - 1) = "/" Then  ' --Add it if it isn't there
+            If Not cr Is Nothing AndAlso cr.Length > 0 AndAlso Not cr.Substring(cr.Length - 1) = "/" Then  ' --Add it if it isn't there
                 cr &= "/"
             End If
             ' CheckoutRoot is set only in Application state here, not saved through UpdateSetting.
