@@ -169,7 +169,7 @@ Partial Class configuration_shipping_UPS_Register
             oli.Text = "CANADA - Ontario"
             inState.Items.Add(oli)
             oli = New ListItem
-            oli.Value = "PI"
+            oli.Value = "PE"
             oli.Text = "CANADA - Prince Edward Island"
             inState.Items.Add(oli)
             oli = New ListItem
