@@ -141,7 +141,15 @@ Public Class configuration_shipping_edit_table
             Dim total As TextBox = e.Item.Cells(0).FindControl("TotalBox")
             charge = e.Item.Cells(1).FindControl("ChargeBox")
 
-            oShipMethod.UpdateLevel(Convert.ToInt32(sId), Convert.ToDouble(total.Text), Convert.ToDouble(charge.Text))
+            Dim dTotal As Double
+            Dim dCharge As Double
+            If Not Double.TryParse(total.Text, System.Globalization.NumberStyles.Float Or System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.CurrentCulture, dTotal) _
+                OrElse Not Double.TryParse(charge.Text, System.Globalization.NumberStyles.Float Or System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.CurrentCulture, dCharge) Then
+                lblError.Text = "Please enter a number for both the total and the charge."
+                Exit Sub
+            End If
+
+            oShipMethod.UpdateLevel(Convert.ToInt32(sId), dTotal, dCharge)
 
         End If 'check if load method was successful
 
