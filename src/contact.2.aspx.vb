@@ -120,6 +120,7 @@ Public Class configuration_contact
 
                 ' This is reached only when all ten writes succeed.
                 lblResponse.Text = "Changes Saved"
+                lblError.Text = ""
                 settingsManager = Nothing
             Catch exc As Exception
                 ' On failure only lblError is set, and lblResponse keeps any earlier text.
