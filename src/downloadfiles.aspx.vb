@@ -21,6 +21,7 @@ Public Class downloadFiles
 
     Private BVFileManager As BusinessLayer.BVFiles
     Private _data As DataProvider
+    Private _filesBound As Boolean = False
 
 
 #Region " Web Form Designer Generated Code "
@@ -64,6 +65,7 @@ Public Class downloadFiles
             If intStatus = 30 Then
                 dgFiles.DataSource = BVFileManager.GetFilesForDownloadKey(DownloadKey.Text.Trim().ToLower())
                 dgFiles.DataBind()
+                _filesBound = True
             Else
                 lblError.Text = "Your order is still processing. When your credit card has been charged your files will be available. Thank you for your patience."
             End If
@@ -135,8 +137,12 @@ Public Class downloadFiles
         End Select
 
         If File.Exists(filePath) Then
-            BVFileManager.RecordDownload(ViewState("downloadKey"), detailID)
             LoadFiles()
+            If Not IsDownloadAvailable(detailID) Then
+                lblError.Text = "This file is no longer available for download."
+                Exit Sub
+            End If
+            BVFileManager.RecordDownload(ViewState("downloadKey"), detailID)
 
             Response.AppendHeader("content-disposition", "attachment; filename=" + fname)
 
@@ -154,5 +160,15 @@ Public Class downloadFiles
         End If
 
     End Sub
+
+    Private Function IsDownloadAvailable(ByVal detailID As String) As Boolean
+        If Not _filesBound Then Return False
+        For Each item As DataGridItem In dgFiles.Items
+            If System.Convert.ToString(dgFiles.DataKeys(item.ItemIndex)) = detailID Then
+                Return item.Cells(1).Text = "Available"
+            End If
+        Next
+        Return False
+    End Function
 
 End Class
