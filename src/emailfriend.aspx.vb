@@ -44,8 +44,7 @@ Public Class EmailFriend1
                 tmpID = Request.Params("id")
             End If
 
-            inMessage.Text = "<a href=" & Application("SiteStandardRoot") & "productinfo.aspx?productid=" & tmpID
-            inMessage.Text += ">" & Application("SiteStandardRoot") & "productinfo.aspx?productid=" & tmpID & "</a>"
+            inMessage.Text = Application("SiteStandardRoot") & "productinfo.aspx?productid=" & tmpID
         End If
     End Sub
 
@@ -62,7 +61,7 @@ Public Class EmailFriend1
             MyMail.Body &= Environment.NewLine & " "
             MyMail.Body &= Environment.NewLine & " "
             MyMail.Body &= Environment.NewLine & " "
-            MyMail.Body &= inMessage.Text
+            MyMail.Body &= Server.HtmlEncode(inMessage.Text)
             MyMail.Body &= Environment.NewLine & " "
             MyMail.Body &= Environment.NewLine & " "
             MyMail.Subject = "Link From " & inEmailFrom.Text
