@@ -129,10 +129,24 @@ Public Class login2
     End Sub
 
     Private Sub RedirectOnComplete()
-        If Not ViewState("ReturnURL") Is Nothing Then
+        If Not ViewState("ReturnURL") Is Nothing AndAlso IsLocalUrl(CStr(ViewState("ReturnURL"))) Then
             Response.Redirect(CStr(ViewState("ReturnURL")), True)
         Else
             Response.Redirect("default.aspx", True)
         End If
     End Sub
+
+    Private Function IsLocalUrl(ByVal url As String) As Boolean
+        If url Is Nothing OrElse url.Length = 0 Then Return False
+        Dim i As Integer
+        For i = 0 To url.Length - 1
+            If AscW(url.Chars(i)) <= 32 Then Return False
+        Next
+        Dim norm As String = url.Replace("\"c, "/"c)
+        If norm.StartsWith("//") Then Return False
+        Dim colon As Integer = norm.IndexOf(":"c)
+        Dim sep As Integer = norm.IndexOfAny(New Char() {"/"c, "?"c, "#"c})
+        If colon >= 0 AndAlso (sep < 0 OrElse colon < sep) Then Return False
+        Return True
+    End Function
 End Class
