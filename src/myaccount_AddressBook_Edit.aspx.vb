@@ -239,12 +239,13 @@ Public Class myaccount_AddressBook_Edit
                 .Zip = postalCode.Text.Trim
                 .Country = lstCountry.SelectedItem.Text
                 .CountryID = lstCountry.SelectedItem.Value
-                ' With the list hidden, only the free-text State is written.
+                ' With the list hidden, the free-text State is written and StateID is set to 0.
                 If lstState.Visible = Success Then
                     .State = lstState.SelectedItem.Text
                     .StateID = lstState.SelectedItem.Value
                 Else
                     .State = state.Text.Trim
+                    .StateID = 0
                 End If
                 .Phone = PhoneNumber.Text.Trim
                 Dim oUser As New BVUsers
