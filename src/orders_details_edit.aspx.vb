@@ -76,7 +76,7 @@ Public Class orders_details_edit
             If Request.Params("id") <> Nothing Then sOrderID = Request.Params("id")
             If sOrderID.Length > 0 Then
                 Try
-                    Me.lblEditID.Text = sOrderID
+                    Me.lblEditID.Text = Server.HtmlEncode(sOrderID)
                     LoadOrder(sOrderID)
                 Catch exc As Exception
                     Me.lblError.Text = exc.Message
@@ -140,8 +140,8 @@ Public Class orders_details_edit
                 Me.lblPaymentMethod.Text = Order.PaymentMethodName
                 Select Case Order.PaymentMethodID
                     Case PaymentMethod.CreditCard
-                        Me.lblPaymentMethod.Text &= "<br>Type: " & Order.CCCardTypeName
-                        Me.lblPaymentMethod.Text &= "<br>Name: " & Order.CCNameOnCard
+                        Me.lblPaymentMethod.Text &= "<br>Type: " & Server.HtmlEncode(Order.CCCardTypeName)
+                        Me.lblPaymentMethod.Text &= "<br>Name: " & Server.HtmlEncode(Order.CCNameOnCard)
 
                         decryptedcc = Order.CCCardNumber.Substring(0, 4)
                         decryptedcc = decryptedcc & "-xxxxxxxx-" & Order.CCCardNumber.Substring(Order.CCCardNumber.Length - 4, 4)
@@ -189,7 +189,7 @@ Public Class orders_details_edit
                 End Select
 
                 If Order.CouponCode.Length > 0 Then
-                    Me.lblPaymentMethod.Text &= "<br>&nbsp;<br>Using Coupon: " & Order.CouponCode
+                    Me.lblPaymentMethod.Text &= "<br>&nbsp;<br>Using Coupon: " & Server.HtmlEncode(Order.CouponCode)
                 End If
 
                 '|--------------------------------------------------------------------------------------------|
@@ -208,7 +208,7 @@ Public Class orders_details_edit
                 '|--------------------------------------------------------------------------------------------|
                 Me.txtUsername.Text = Order.UserName
                 Me.lblUserID.Text = Order.UserID
-                Me.lblCCNumber.Text = Order.CCCardNumber
+                Me.lblCCNumber.Text = decryptedcc
                 Me.lblTime.Text = Order.TimeOfOrder.ToString
                 Me.lblStatus.Text = Order.StatusName
 
@@ -222,7 +222,7 @@ Public Class orders_details_edit
                 End Try
                 CalculateGrandTotal()
             Else
-                Me.lblError.Text = "Couldn't Load Order ID " & OrderID
+                Me.lblError.Text = "Couldn't Load Order ID " & Server.HtmlEncode(OrderID)
             End If
         Catch exc As Exception
             Me.lblError.Text = "There was an error loading this order: " & exc.Message
@@ -329,7 +329,10 @@ Public Class orders_details_edit
         UserID = GetUserID(Me.txtUsername.Text)
         tmpKey = Me.txtUsername.Text & Me.lblGrandTotal.Text
         oEncryptor = New DESEncryptor(tmpKey)
-        encryptedCCNumber = oEncryptor.Encode(lblCCNumber.Text)
+        Dim SavedOrder As New Order
+        Dim ccNumber As String = ""
+        If SavedOrder.Load(Me.lblEditID.Text) = bSuccess Then ccNumber = SavedOrder.CCCardNumber
+        encryptedCCNumber = oEncryptor.Encode(ccNumber)
 
         Try
             Dim dp As New DataProvider
