@@ -121,11 +121,13 @@ Partial Class configuration_payment
 
             ' The item's Value is stored as is, and PopulateChargeOptions matches it back by
             ' Value.
-            Dim pCharge As String = ChargeAtCheckout.SelectedItem.Value
+            Dim pCharge As String = ChargeAtCheckout.SelectedValue
             Dim Config As New Application.ApplicationSettings
 
             'update it *****************************************************
-            Config.UpdateSetting("ChargeAtCheckout", pCharge)
+            If ChargeAtCheckout.SelectedIndex >= 0 Then
+                Config.UpdateSetting("ChargeAtCheckout", pCharge)
+            End If
 
             If chkCreditCardAllowed.Checked = ckHolder Then
                 Config.UpdateSetting("CreditCardAllowed", 1)
