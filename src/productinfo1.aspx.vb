@@ -326,6 +326,7 @@ Public Class productinfo1
                     If Not objImageInfo Is Nothing Then
                         iWidth = objImageInfo.Width
                         iHeight = objImageInfo.Height
+                        objImageInfo.Dispose()
                     End If
                     objImageInfo = Nothing
                 End If
@@ -715,6 +716,8 @@ Public Class productinfo1
                         Dim strImage As String = GetSwatchURL(dtFirstValues.Rows(iFirst).Item("id"))
                         If strImage.Length > 1 Then
                             tcOptionControl.Text = "<img src=" & strImage & " border=0><br>" & dtFirstValues.Rows(iFirst).Item("name")
+                        Else
+                            tcOptionControl.Text = dtFirstValues.Rows(iFirst).Item("name")
                         End If
                         strImage = Nothing
                     Else
@@ -812,6 +815,8 @@ Public Class productinfo1
                         Dim strImage As String = GetSwatchURL(dtFirstValues.Rows(iFirst).Item("id"))
                         If strImage.Length > 1 Then
                             tcOptionDesc.Text = "<img src=" & strImage & " border=0><br>" & dtFirstValues.Rows(iFirst).Item("name")
+                        Else
+                            tcOptionDesc.Text = dtFirstValues.Rows(iFirst).Item("name")
                         End If
                         strImage = Nothing
                     Else
