@@ -125,6 +125,7 @@ Public Class products_products_edit_images
         sImageURL = GetLargeImageURL()
 
         imgLarge.ImageURL = sImageURL
+        imgLarge.Visible = True
 
            ' GetLargeImageURL always starts with "../", so the string has at least three
            ' characters and Substring cannot throw.
@@ -146,6 +147,7 @@ Public Class products_products_edit_images
         sImageURL = GetMediumImageURL()
 
         imgMedium.ImageURL = sImageUrl
+        imgMedium.Visible = True
 
         extension = sImageUrl.Substring(sImageUrl.Length - 3, 3).ToLower()
         If extension = "swf" Then
@@ -162,6 +164,7 @@ Public Class products_products_edit_images
         imgSmall.ImageUrl = ""
         sImageURL = GetSmallImageURL()
         imgSmall.ImageURL = sImageURL
+        imgSmall.Visible = True
         extension = sImageUrl.Substring(sImageUrl.Length - 3, 3).ToLower()
         If extension = "swf" Then
             imgSmall.Visible = False
@@ -365,10 +368,13 @@ Public Class products_products_edit_images
 
     Sub btnGenerateMedium_OnClick(Sender As Object, E As ImageClickEventArgs)
 
-        ' Non-numeric or empty text throws FormatException here. This is outside the Try below, so
-        ' it is not shown in a label.
-        Dim MedWidth As Integer = Convert.ToInt32(inMedWidth.Text)
-        Dim MedHeight As Integer = Convert.ToInt32(inMedHeight.Text)
+        ' Non-numeric or empty text is shown in lblErrorMedium and nothing is generated.
+        Dim MedWidth As Integer
+        Dim MedHeight As Integer
+        If Not Integer.TryParse(inMedWidth.Text, MedWidth) OrElse Not Integer.TryParse(inMedHeight.Text, MedHeight) Then
+            lblErrorMedium.Text = "Width and height must be whole numbers."
+            Exit Sub
+        End If
         Dim MedColor As Color = System.Drawing.Color.White
 		
 		
@@ -430,8 +436,12 @@ Public Class products_products_edit_images
 
     Sub btnGenerateSmall_OnClick(Sender As Object, E As ImageClickEventArgs)
 
-        Dim SmallWidth As Integer = Convert.ToInt32(inSmallWidth.Text)
-        Dim SmallHeight As Integer = Convert.ToInt32(inSmallHeight.Text)
+        Dim SmallWidth As Integer
+        Dim SmallHeight As Integer
+        If Not Integer.TryParse(inSmallWidth.Text, SmallWidth) OrElse Not Integer.TryParse(inSmallHeight.Text, SmallHeight) Then
+            lblErrorSmall.Text = "Width and height must be whole numbers."
+            Exit Sub
+        End If
         Dim SmallColor As Color = System.Drawing.Color.White
 		
         Select Case lstSmallColor.SelectedItem.Value.ToUpper()
@@ -472,13 +482,13 @@ Public Class products_products_edit_images
 
 
         If ShowBadExt = True Then
-            lblErrorLarge.Text = "Auto-Generate only works on .jpg, .gif, and .png files."
+            lblErrorSmall.Text = "Auto-Generate only works on .jpg, .gif, and .png files."
         Else
             Try
                 ResizeImage(CheckProductImagePath(SourcePath), CheckProductImagePath(DestPath), SmallHeight, SmallWidth, SmallColor)
                 LoadImages()
             Catch ex As Exception
-                lblErrorLarge.Text = ex.Message
+                lblErrorSmall.Text = ex.Message
             End Try
         End If
 
@@ -486,17 +496,18 @@ Public Class products_products_edit_images
 
     'THE MAIN FUNCTION TO RESIZE
     Sub ResizeImage(CurrentImagePath As String, NewImagePath As String, NewHeight As Integer, NewWidth As Integer, BgColor As Color)
+        Dim objCurrentImage As System.Drawing.Image = Nothing
+        Dim objTempImage As System.Drawing.Image = Nothing
+        Dim objNewImage As Bitmap = Nothing
         Try
             'Be inside the try
             'Start the functionality
-            Dim objCurrentImage As System.Drawing.Image = System.Drawing.Image.FromFile(CurrentImagePath)
+            objCurrentImage = System.Drawing.Image.FromFile(CurrentImagePath)
 
             'Set ratios
             Dim ExistingRatio As Double = 0
             Dim DestRatio As Double = 0
 
-            Dim objTempImage As System.Drawing.Image
-            Dim objNewImage As Bitmap
             Dim objGraphic As Graphics
             Dim pTop As Integer
             Dim pLeft As Integer
@@ -544,14 +555,15 @@ Public Class products_products_edit_images
             pLeft = Convert.ToInt32((Convert.ToDouble(NewHeight) - Convert.ToDouble(objTempImage.Height)) / 2)
             objGraphic.DrawImage(objTempImage, pTop, pLeft, objTempImage.Width, objTempImage.Height)
             objGraphic.Dispose()
-            objNewImage.Save(NewImagePath)
-            objNewImage = Nothing
-            objCurrentImage = Nothing
-            objTempImage = Nothing
+            objNewImage.Save(NewImagePath, objCurrentImage.RawFormat)
         Catch ex As Exception
             ' Every failure reaches the caller as an ArgumentException, so the button handlers
             ' only need to show ex.Message.
             Throw New ArgumentException("Couldn't Resize Image: " & ex.Message)
+        Finally
+            If objNewImage IsNot Nothing Then objNewImage.Dispose()
+            If objTempImage IsNot Nothing Then objTempImage.Dispose()
+            If objCurrentImage IsNot Nothing Then objCurrentImage.Dispose()
         End Try
 
     End Sub
@@ -586,7 +598,7 @@ Public Class products_products_edit_images
             RotateImage(CheckProductImagePath(DestPath))
             LoadImages()
         Catch ex As Exception
-            lblErrorLarge.Text = ex.message
+            lblErrorMedium.Text = ex.message
         End Try
     End Sub
 
@@ -600,7 +612,7 @@ Public Class products_products_edit_images
             RotateImage(CheckProductImagePath(DestPath))
             LoadImages()
         Catch ex As Exception
-            lblErrorLarge.Text = ex.message
+            lblErrorSmall.Text = ex.message
         End Try
     End Sub
 
