@@ -175,6 +175,7 @@ Public Class products_inventory
 			dgProductList.DataSource = thisProductManager.GetProducts(lstCategories.SelectedItem.Value, inName.Text, inSKU.Text, lstSortOrder.SelectedItem.Value, lstStatus.SelectedItem.Value)
 			dgProductList.DataBind()
 			lblResponse.Text = dgProductList.Items.Count & " Products Found"
+			lblError.Text = ""
 		Catch ex As Exception
 			lblError.Text = ex.Message
 		End Try
