@@ -397,7 +397,9 @@ Public Class products_inventory_edit
 			lblError.Text = "Error While Setting Up Product To Save"
 		End If
 		oProductCur = Nothing
-		Response.Redirect("products_inventory_edit.aspx?id=" + inEditID.Text)
+		If lblError.Text = "" Then
+			Response.Redirect("products_inventory_edit.aspx?id=" + inEditID.Text)
+		End If
 	End Sub
 
 
