@@ -266,6 +266,7 @@ Public Class reports_affiliates
 			iVal = iVal - 1
 			SetMonths(iVal.ToString)
 		End If
+		dgList.CurrentPageIndex = 0
 		FillList()
 	End Sub
 
@@ -281,6 +282,7 @@ Public Class reports_affiliates
 			iVal = iVal + 1
 			SetMonths(iVal.ToString)
 		End If
+		dgList.CurrentPageIndex = 0
 		FillList()
 	End Sub
 
