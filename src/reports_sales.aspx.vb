@@ -98,6 +98,7 @@ Public Class reports_sales
             Dim results As DataTable = o.GetMonthlyOrders(lstMonth.SelectedItem.Value, lstYear.SelectedItem.Value)
             Dim count As Integer = results.Rows.Count
 
+            lblResponse.Text = ""
             If count > 0 Then
                 ' The last row returned is read as the month's totals rather than a day: its
                 ' OrderCount and OrderTotal feed the summary line.
