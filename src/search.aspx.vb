@@ -98,8 +98,8 @@ Public Class search
         If iPageCount < 2 Then
             lblRecordsFound.Visible = False
         End If
-        ' A missing StartPage converts to 0 and is raised to 1 below.
-        iStartPage = Request.Params("StartPage")
+        ' A missing, empty or non-numeric StartPage parses to 0 and is raised to 1 below.
+        Integer.TryParse(Request.Params("StartPage"), iStartPage)
         If iStartPage < 1 Then
             iStartPage = 1
         End If
