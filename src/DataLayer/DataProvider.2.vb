@@ -57,6 +57,7 @@ Partial Public Class DataProvider
         If reader.Read Then
             NewID = reader("NewID")
         End If
+        reader.Close()
         Return NewID
     End Function
 
@@ -362,6 +363,7 @@ Partial Public Class DataProvider
         If reader.Read Then
             paymentStatus = reader("PaymentStatus")
         End If
+        reader.Close()
         Return paymentStatus
     End Function
     ''' <summary>
@@ -526,6 +528,7 @@ Partial Public Class DataProvider
         If reader.Read Then
             strFileName = reader("fileName")
         End If
+        reader.Close()
         Return strFileName
     End Function
 
