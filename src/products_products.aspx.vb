@@ -206,6 +206,9 @@ Public Class products_products
 		Dim productid As String = CType(Me.dgProductList.DataKeys.Item(e.Item.ItemIndex), String)
 		Dim p As New GarbeTor.StoreObjects.ProductManager
 		p.DeleteProduct(productid)
+		If dgProductList.Items.Count = 1 AndAlso dgProductList.CurrentPageIndex > 0 Then
+			dgProductList.CurrentPageIndex -= 1
+		End If
 		Call FillProductList()
 	End Sub
 
