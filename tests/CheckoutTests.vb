@@ -244,6 +244,9 @@ Public Class CheckoutTests
                     shop.Get("checkout_confirm.aspx")
                     Assert.Contains(">" & table & "<", shop.Html)
                     Assert.Contains("lblShippingTotal"">$4.00<", shop.Html)
+                    shop.Click("DeleteButton")
+                    Assert.Contains("lblSubTotal"">$30.00<", shop.Html)
+                    Assert.Contains("lblGrandTotal"">$34.00<", shop.Html)
                 End Sub, "USPSUsername", "shop", "USPSPassword", "secret")
         Finally
             w.Get("admin/configuration_shipping_rules.aspx")
@@ -381,8 +384,14 @@ Public Class CheckoutTests
             PayByCard(shop, Unique("f") & "@example.com")
             shop.Click("DownloadButton")
             Assert.Contains("Available", shop.Html)
+            Dim page = shop.Html, at = shop.Url
             shop.Click("DownloadButton")
             Assert.Equal("guide for " & name, shop.Html)
+            ' The button of the page shown before the download is still there: a second click gets no file.
+            shop.Html = page
+            shop.Url = at
+            shop.Click("DownloadButton")
+            Assert.Contains("This file is no longer available for download.", shop.Html)
             shop.Get(shop.Url.PathAndQuery)
             Assert.Contains("Download Limit Reached", shop.Html)
             Assert.DoesNotContain("DownloadButton", shop.Html)

@@ -125,6 +125,9 @@ Public Class StorefrontTests
             Assert.DoesNotContain("No Results Found", shop.Html)
             shop.Click("btnSearch", "inKeyword", tag & "zz")
             Assert.Contains("Product Search - No Results Found", shop.Html)
+            shop.Get("search.aspx?StartPage=")
+            shop.Click("btnSearch", "inKeyword", tag)
+            Assert.Contains(">A" & tag & "<", shop.Html)
         Finally
             CatalogueTests.DeleteProducts(w, tag)
         End Try
