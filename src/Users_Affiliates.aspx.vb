@@ -64,9 +64,6 @@ Public Class Users_Affiliates
 		Else
 			lblResponse.Text = "No Affiliates Found"
 		End If
-		If dgCategoriesList.CurrentPageIndex > 0 AndAlso dgCategoriesList.CurrentPageIndex * dgCategoriesList.PageSize >= i Then
-			dgCategoriesList.CurrentPageIndex = Math.Max(0, (i - 1) \ dgCategoriesList.PageSize)
-		End If
 		dgCategoriesList.DataSource = dt
 		dgCategoriesList.DataBind()
 		oAff = Nothing
@@ -86,6 +83,9 @@ Public Class Users_Affiliates
 		CurrAffiliate = New StoreObjects.Affiliate
 
 		CurrAffiliate.DeleteAffiliate(sID)
+		If dgCategoriesList.Items.Count = 1 AndAlso dgCategoriesList.CurrentPageIndex > 0 Then
+			dgCategoriesList.CurrentPageIndex -= 1
+		End If
 		CurrAffiliate = Nothing
 
 		' The grid must be rebound from the data source for the deleted row to disappear.
