@@ -42,6 +42,25 @@ Public Class BV2Store
     End Function
 
     ''' <summary>
+    ''' The value of the "remember me" cookie (GarbeTor2): the user name in a forms ticket that the
+    ''' machine key encrypts and signs, so that no client can write one for another user.
+    ''' </summary>
+    Public Shared Function GetLoginCookieValue(ByVal userName As String) As String
+        Return Security.FormsAuthentication.Encrypt(New Security.FormsAuthenticationTicket(1, userName, Now, Date.MaxValue, True, ""))
+    End Function
+
+    ''' <summary>
+    ''' The user name in a "remember me" cookie's value; "" when it is no ticket of this store.
+    ''' </summary>
+    Public Shared Function GetLoginCookieUserName(ByVal cookieValue As String) As String
+        Try
+            Return Security.FormsAuthentication.Decrypt(cookieValue).Name
+        Catch ex As Exception
+            Return ""
+        End Try
+    End Function
+
+    ''' <summary>
     ''' The visitor's cart, keyed by Session("cartID"). A new ID is made the first time.
     ''' </summary>
     Public Shared Function GetCurrentShoppingCart() As StoreObjects.ShoppingCart

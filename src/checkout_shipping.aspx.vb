@@ -45,7 +45,7 @@ Partial Class checkout_shipping
             If cookie Is Nothing = False Then
                 Dim u As UserAccount
                 Dim compUsers As New GarbeTor.BusinessLayer.BVUsers()
-                u = compUsers.GetUserAccountByUserName(cookie.Value)
+                u = compUsers.GetUserAccountByUserName(BV2Store.GetLoginCookieUserName(cookie.Value))
                 If u Is Nothing = False Then
                     Session.Item("AuthenticatedUserID") = u.ID
                     Cache.Insert("AuthenticatedUser" & u.ID, _

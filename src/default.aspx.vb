@@ -41,7 +41,7 @@ Public Class _default
         If Not authCookie Is Nothing Then
             Dim tmpUserMan As New BusinessLayer.BVUsers
             Dim account As UserAccount
-            uname = authCookie.Value
+            uname = BV2Store.GetLoginCookieUserName(authCookie.Value)
             account = tmpUserMan.GetUserAccountByUserName(uname)
             If Not account Is Nothing Then
                 Session("AuthenticatedUserID") = account.ID

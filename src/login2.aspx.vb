@@ -60,7 +60,7 @@ Public Class login2
                 If Not BVCookie Is Nothing Then
                     Dim users As New BusinessLayer.BVUsers
                     Dim ua As UserAccount
-                    ua = users.GetUserAccountByUserName(BVCookie.Value)
+                    ua = users.GetUserAccountByUserName(BV2Store.GetLoginCookieUserName(BVCookie.Value))
                     If Not ua Is Nothing Then
                         Session("AutoLoginAttempted") = 1
                         inUsername.Text = ua.UserName
@@ -106,7 +106,7 @@ Public Class login2
                     If inRememberMe.Checked = True Then
                         If Request.Browser.Cookies = True Then
                             Try
-                                Dim bvCookie As New HttpCookie("GarbeTor2", inUsername.Text)
+                                Dim bvCookie As New HttpCookie("GarbeTor2", BV2Store.GetLoginCookieValue(inUsername.Text))
                                 bvCookie.Expires = Date.MaxValue
                                 Response.Cookies.Add(bvCookie)
                             Catch ex As Exception

@@ -81,7 +81,7 @@ Public Class AccountTests
         Dim email = NewEmail()
         NewAccount(email)
         Dim cookie = SignIn(email, Pass, True).Cookies.GetCookies(WebForm.BaseUrl)("GarbeTor2")
-        Assert.Equal(email, cookie.Value)
+        Assert.DoesNotContain(email, cookie.Value)   ' a ticket, not the plain user name
         Dim later As WebForm = Nothing
         For Each start In {"default.aspx", "myaccount.aspx"}
             later = New WebForm()
