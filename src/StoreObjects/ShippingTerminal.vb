@@ -792,7 +792,7 @@ Namespace StoreObjects
             Dim sXML As String = ""
 
             Dim m_ms As MemoryStream = New MemoryStream()
-            Dim m_writer As XmlTextWriter = New XmlTextWriter(m_ms, System.Text.Encoding.UTF8)
+            Dim m_writer As XmlTextWriter = New XmlTextWriter(m_ms, New System.Text.UTF8Encoding(False))
 
             m_writer.WriteStartElement("RateRequest")
             m_writer.WriteAttributeString("USERID", CType(HttpContext.Current.Application("Shipping_USPS_Username"), String))
@@ -816,9 +816,9 @@ Namespace StoreObjects
             m_writer.Flush()
             m_writer.Close()
 
-            ' GetBuffer returns the stream's whole internal buffer, not only the bytes written.
-            ' The Char array is converted to a String because Option Strict is Off.
-            sXML = Encoding.UTF8.GetChars(m_ms.GetBuffer())
+            ' ToArray gives only the bytes written. The Char array is converted to a String
+            ' because Option Strict is Off.
+            sXML = Encoding.UTF8.GetChars(m_ms.ToArray())
 
             m_writer = Nothing
             m_ms = Nothing
@@ -993,7 +993,7 @@ Namespace StoreObjects
             Dim sXML As String = ""
 
             Dim m_ms As MemoryStream = New MemoryStream()
-            Dim m_writer As XmlTextWriter = New XmlTextWriter(m_ms, System.Text.Encoding.UTF8)
+            Dim m_writer As XmlTextWriter = New XmlTextWriter(m_ms, New System.Text.UTF8Encoding(False))
 
             m_writer.WriteStartElement("IntlRateRequest")
             m_writer.WriteAttributeString("USERID", CType(HttpContext.Current.Application("Shipping_USPS_Username"), String))
@@ -1015,7 +1015,7 @@ Namespace StoreObjects
             m_writer.Flush()
             m_writer.Close()
 
-            sXML = Encoding.UTF8.GetChars(m_ms.GetBuffer())
+            sXML = Encoding.UTF8.GetChars(m_ms.ToArray())
 
             m_writer = Nothing
             m_ms = Nothing

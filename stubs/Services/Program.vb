@@ -113,14 +113,14 @@ Module Program
             "</Description><HelpFile></HelpFile><HelpContext>1000440</HelpContext></Error>"
     End Function
 
-    ' The code appends the request XML raw (with a byte-order mark and trailing NULs) after "XML=".
+    ' The code appends the request XML raw after "XML=".
     Private Function RateUsps(ByVal rawUrl As String) As String
         Dim query As String = If(rawUrl.Contains("?"), rawUrl.Substring(rawUrl.IndexOf("?"c) + 1), "")
         Dim api As Match = Regex.Match(query, "(?:^|&)API=([^&]*)", RegexOptions.IgnoreCase)
         Dim at As Integer = query.IndexOf("XML=", StringComparison.OrdinalIgnoreCase)
         Dim request As New XmlDocument()
         Try
-            request.LoadXml(Uri.UnescapeDataString(query.Substring(at + 4)).Replace(ChrW(0), "").Trim(ChrW(&HFEFF), " "c, vbCr, vbLf))
+            request.LoadXml(Uri.UnescapeDataString(query.Substring(at + 4)))
         Catch ex As Exception
             Return Xml(UspsError("XML syntax error or missing XML: " & ex.Message))
         End Try
