@@ -947,7 +947,7 @@ Namespace StoreObjects
 
             'Return
             If sTempPostage.Length > 0 Then
-                bRet = System.Convert.ToDouble(sTempPostage)
+                bRet = System.Convert.ToDouble(sTempPostage, System.Globalization.CultureInfo.InvariantCulture)
             Else
                 bRet = -1
             End If
@@ -1152,7 +1152,7 @@ Namespace StoreObjects
 
             'Return
             If sTempPostage.Length > 0 Then
-                bRet = System.Convert.ToDouble(sTempPostage)
+                bRet = System.Convert.ToDouble(sTempPostage, System.Globalization.CultureInfo.InvariantCulture)
             Else
                 bRet = -1
             End If
@@ -1360,7 +1360,7 @@ Namespace StoreObjects
                     HttpContext.Current.Trace.Write("Errors = " & sErrorMessage)
 
                     If dResponseAmount.Length > 0 Then
-                        bRet = System.Convert.ToDouble(dResponseAmount)
+                        bRet = System.Convert.ToDouble(dResponseAmount, System.Globalization.CultureInfo.InvariantCulture)
                     Else
                         bRet = -1
                     End If
