@@ -90,15 +90,14 @@ Public Class Users_MailingLists_Send
                     ' loop, and those before it have already been sent to.
                     For i = 0 To members.Rows.Count - 1
                         Dim row As DataRow = members.Rows(i)
-                        ' A DBNull in username, firstname or lastname throws InvalidCastException
-                        ' here and ends the run.
-                        SendMessageTo(CType(row.Item("username"), String), _
-                            CType(row.Item("firstname"), String), _
-                            CType(row.Item("lastname"), String))
+                        ' A DBNull in username throws InvalidCastException here and ends the run;
+                        ' an empty first or last name is sent as "".
+                        ' Counts deliveries: SendMessageTo catches SMTP failures itself and
+                        ' returns False for them.
+                        If SendMessageTo(CType(row.Item("username"), String), _
+                            row.Item("firstname").ToString(), _
+                            row.Item("lastname").ToString()) Then recipentcount = recipentcount + 1
                         row = Nothing
-                        ' Counts calls, not deliveries. SendMessageTo catches SMTP failures
-                        ' itself, so a failed send is still counted.
-                        recipentcount = recipentcount + 1
                     Next
                     SuccessLabel.Text = "Your message was sent to " & CType(recipentcount, String) & _
                     " list memebers."
@@ -117,9 +116,10 @@ Public Class Users_MailingLists_Send
     ''' username is also the To address. The placeholders &lt;&lt;username&gt;&gt;,
     ''' &lt;&lt;firstname&gt;&gt; and &lt;&lt;lastname&gt;&gt; are replaced in the trimmed subject
     ''' and body. For example, "Dear &lt;&lt;firstname&gt;&gt;" with firstname Ann becomes "Dear
-    ''' Ann".
+    ''' Ann". Returns True when the mail server took the message.
     ''' </summary>
-    Sub SendMessageTo(ByVal username As String, ByVal firstname As String, ByVal lastname As String)
+    Function SendMessageTo(ByVal username As String, ByVal firstname As String, ByVal lastname As String) As Boolean
+        Dim sent As Boolean = False
         Dim Message As New System.Web.Mail.MailMessage()
         Message.To = username
         Message.From = FromField.Text.Trim()
@@ -157,11 +157,13 @@ Public Class Users_MailingLists_Send
                 Mail.SmtpMail.SmtpServer = "localhost"
             End If
             Mail.SmtpMail.Send(Message)
+            sent = True
         Catch exc As Exception
             System.Web.HttpContext.Current.Trace.Warn("Error while sending license request mail: " & exc.Message & " in " & exc.Source & " StackTrack: " & exc.StackTrace)
         End Try
         Message = Nothing
-    End Sub
+        Return sent
+    End Function
 
 
 End Class

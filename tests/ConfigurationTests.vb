@@ -21,7 +21,7 @@ Public Class ConfigurationTests
     End Function
 
     ' Opens a page, posts the button with the given fields, checks the answer, then posts the old values back.
-    Private Shared Sub SaveAndRestore(w As WebForm, page As String, button As String, saved As String, check As Action, ParamArray pairs() As String)
+    Friend Shared Sub SaveAndRestore(w As WebForm, page As String, button As String, saved As String, check As Action, ParamArray pairs() As String)
         w.Get(page)
         Dim old = pairs.Where(Function(p, i) i Mod 2 = 0).SelectMany(Function(n) {n, w.Field(n)}).ToArray()
         Try

@@ -189,6 +189,14 @@ Public Class UsersTests
         For Each user In users
             Assert.Single(mails, Function(m) m.Contains("X-RcptTo: " & user & "@example.com") AndAlso m.Contains("Dear Pat " & user & " (" & user & "@example.com)"))
         Next
+        ' A mail server that can't be reached takes no message, and none is counted as sent.
+        Dim sendPage = w.Url.ToString()
+        ConfigurationTests.SaveAndRestore(WebForm.AdminLogin(), "admin/configuration_mailserver.aspx", "btnSave", "Changes Saved",
+            Sub()
+                w.Get(sendPage)
+                w.Click("SendMailButton", "SubjectField", "News " & name, "BodyField", "Dear <<firstname>>")
+                Assert.Contains("Your message was sent to 0 list memebers.", w.Html)
+            End Sub, "inMailServer", "nomail.invalid")
     End Sub
 
 End Class
