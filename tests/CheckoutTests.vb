@@ -182,6 +182,13 @@ Public Class CheckoutTests
             shop.Click("btnApply", "inCouponCode", code.ToLower())
             Assert.Contains(">" & code & "<", shop.Html)
             Assert.Contains("Subtotal: $20.00", shop.Html)
+            ' One lamp reaches neither threshold, so shipping is not discounted either.
+            shop.Click("btnCheckout")
+            EnterAddress(shop)
+            ChooseShipping(shop, "1")
+            shop.Click("btnContinue", Card(Unique("c") & "@example.com", "4111111111111111", "12", CStr(Date.Today.Year + 1)))
+            Assert.Matches("lblShippingTotal"">\$5.00<", shop.Html)
+            shop.Get("cart.aspx")
             shop.Click("EditButton")
             shop.Click("btnSave", "inQty", "2")
             Assert.Contains("Order Discounts: $4.00", shop.Html)

@@ -1133,8 +1133,8 @@ Public Class ShoppingCart
         If Not retTable Is Nothing Then
             Dim counter As Integer = 0
             Dim applyDiscount As Boolean
-            ' Every active shipping discount row is considered here, without the qualifyQty or qualifyTotal
-            ' tests that GetOrderDiscounts applies. A percentage row is taken of AddPrice, the
+            ' A row applies only when the unit count and SubTotal reach its qualifyQty and
+            ' qualifyTotal, as in GetOrderDiscounts. A percentage row is taken of AddPrice, the
             ' shipping amount passed in.
             For counter = 0 To retTable.Rows.Count - 1
                 Dim rDataRow As DataRow = retTable.Rows(counter)
@@ -1148,6 +1148,7 @@ Public Class ShoppingCart
                     End If
                 Else : applyDiscount = True
                 End If
+                If ItemCount < rDataRow("qualifyQty") Or SubTotal < rDataRow("qualifyTotal") Then applyDiscount = False
                 If applyDiscount = True Then
                     If rDataRow("type") = 1 Then
                         dTotalDiscounts = dTotalDiscounts + Math.Round((rDataRow("amount") / 100.0) * AddPrice, 2)
