@@ -663,6 +663,8 @@ Public Class productinfo1
         Dim Product As New Product                                    'New Product Object
         'Hidden Field Tabindex
         Dim strTabIndex As String = "inv"
+        'Outside edit mode the first option in stock is checked
+        Dim bCheckInStock As Boolean = True
         If Attributes.Rows.Count > 0 Then
             If Attributes.Rows.Count > 1 Then
                 '2 Inventory Attributes, need to populate table
@@ -753,7 +755,7 @@ Public Class productinfo1
                                 raOption.Checked = True
                             End If
                         Else
-                            If iFirst = 0 And iSecond = 0 Then
+                            If bCheckInStock Then
                                 raOption.Checked = True
                             End If
                         End If
@@ -767,6 +769,7 @@ Public Class productinfo1
                         Dim invAttributes As New InventoryQuantity(strSelectedValue)
                         If invAttributes.Qty > 0 Then
                             tcOption.Controls.Add(raOption)
+                            If raOption.Checked Then bCheckInStock = False
                         Else
                             tcOption.Text = "&nbsp;"
                         End If
@@ -834,7 +837,7 @@ Public Class productinfo1
                             raOption.Checked = True
                         End If
                     Else
-                        If iFirst = 0 Then
+                        If bCheckInStock Then
                             raOption.Checked = True
                         End If
                     End If
@@ -847,6 +850,7 @@ Public Class productinfo1
                     Dim invAttributes As New InventoryQuantity(strSelectedValue)
                     If invAttributes.Qty > 0 Then
                         tcOptionControl.Controls.Add(raOption)
+                        If raOption.Checked Then bCheckInStock = False
                     Else
                         tcOptionControl.Text = "&nbsp;"
                     End If

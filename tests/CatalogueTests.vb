@@ -170,12 +170,20 @@ Public Class CatalogueTests
             Dim id = NewProduct(w, name, "50.00")
             w.Get("admin/products_products_edit_attributes.aspx?id=" & id)
             w.Click("btnAddAttribute", "inNewName", "Colour", "lstNewType", "1", "chkInventory", "on")
-            w.Get("admin/" & WebUtility.HtmlDecode(Regex.Match(w.Html, "href=(products_products_edit_attributes.aspx\?[^ >]*AddAttItemID=[^ >]*)").Groups(1).Value))
-            Dim item = Regex.Match(w.Url.Query, "ItemID=(\d+)").Groups(1).Value
-            w.Click("btnSave", "inName", "Black")
+            Dim items As New List(Of String)
+            For Each colour In {"Black", "Brown"}
+                w.Get("admin/" & WebUtility.HtmlDecode(Regex.Match(w.Html, "href=(products_products_edit_attributes.aspx\?[^ >]*AddAttItemID=[^ >]*)").Groups(1).Value))
+                items.Add(Regex.Match(w.Url.Query, "ItemID=(\d+)").Groups(1).Value)
+                w.Click("btnSave", "inName", colour)
+            Next
             w.Get("admin/products_inventory_edit.aspx?id=" & id)
-            w.Click("btnSave", "inv" & item & "-0", "4")
-            Assert.Equal("4", w.Field("inv" & item & "-0"))
+            w.Click("btnSave", "inv" & items(1) & "-0", "4")
+            Assert.Equal("4", w.Field("inv" & items(1) & "-0"))
+            ' Black, the first colour, is out of stock, so Brown is checked and goes to the cart.
+            Dim shop As New WebForm()
+            shop.Get("productinfo.aspx?ProductID=" & id)
+            shop.Click("btnAddButton", "inQty", "1")
+            Assert.Contains("Colour:Brown", shop.Html)
         Finally
             DeleteProducts(w, name)
         End Try
