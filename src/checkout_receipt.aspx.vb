@@ -92,7 +92,10 @@ Public Class checkout_receipt
                 Dim unit As GarbeTor.StoreObjects.PaymentTerminal
 
 
-                If _cart.CartLegacyData.CreditCardInfo(0).IsPaymentMethodIDNull = False Then
+                If _cart.CheckForOrder() = False Then
+                    'Order Couldn't be saved. Cart wasn't clean to do so. Checked before any payment is taken.
+                    CartError()
+                ElseIf _cart.CartLegacyData.CreditCardInfo(0).IsPaymentMethodIDNull = False Then
 
                     Select Case _cart.CartLegacyData.CreditCardInfo(0).PaymentMethodID
                         Case "1"
